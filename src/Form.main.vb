@@ -211,7 +211,7 @@ Partial Public Class FormMain
         Try
             ' Keeps the trailing "\": "C:\proj\rules.ini" gives "C:\proj\". With no "\" the result
             ' is "".
-            GetDirFromPath = path.Substring(0, path.LastIndexOf("\") + 1)
+            GetDirFromPath = path.Substring(0, path.LastIndexOf(System.IO.Path.DirectorySeparatorChar) + 1)
         Catch ex As Exception
             GetDirFromPath = ""
         End Try
@@ -221,7 +221,7 @@ Partial Public Class FormMain
         Dim s As String
         Dim i As Integer
         Try
-            i = path.LastIndexOf("\")
+            i = path.LastIndexOf(System.IO.Path.DirectorySeparatorChar)
             ' With no "\" the index is -1 and this Substring throws, so the function returns ""
             ' instead of the whole path.
             s = path.Substring(0, i)
@@ -253,8 +253,8 @@ Partial Public Class FormMain
                 ' Grows the array by one per folder; the array must already exist, even if empty,
                 ' because Length on Nothing throws.
                 ReDim Preserve DirListFromFilesystem(DirListFromFilesystem.Length)
-                ' Every folder found is stored with a trailing "\".
-                DirListFromFilesystem(DirListFromFilesystem.Length - 1) = d & "\"
+                ' Every folder found is stored with a trailing separator ("\" on Windows).
+                DirListFromFilesystem(DirListFromFilesystem.Length - 1) = d & System.IO.Path.DirectorySeparatorChar
                 DirSearch(d)
             Next
         Catch excpt As Exception

@@ -191,7 +191,7 @@ Partial Public Class FormMain
         Else
             ' Without a project name, the last path segment is used, so "C:\Proj\Hus1" gives
             ' "Hus1". A trailing backslash gives an empty name.
-            htmlString &= System.Net.WebUtility.HtmlEncode(TextBoxFolder.Text.Substring(TextBoxFolder.Text.LastIndexOf("\") + 1)) & "<br>"
+            htmlString &= System.Net.WebUtility.HtmlEncode(TextBoxFolder.Text.Substring(TextBoxFolder.Text.LastIndexOf(System.IO.Path.DirectorySeparatorChar) + 1)) & "<br>"
         End If
         htmlString &= System.Net.WebUtility.HtmlEncode(TextBoxFolder.Text) & "<br>"
         htmlString &= Format(Now, "yyyy-MM-dd HH:mm:ss")

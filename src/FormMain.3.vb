@@ -204,8 +204,7 @@ Partial Public Class FormMain
         End If
 
 
-        ' Whatever ic is, group 3 is checked only when justFolder is False.
-        If ((justFolder And ic = 2) Or Not justFolder) AndAlso (iniFile.GetString("Files", "Files.Name.F3", "False") = "True" And Not justFolder) Then
+        If ((justFolder And ic = 3) Or Not justFolder) AndAlso iniFile.GetString("Files", "Files.Name.F3", "False") = "True" Then
             Filename = iniFile.GetString("Files.Name.F3", "Filename", "")
 
             If Filename <> "" Then

@@ -275,7 +275,7 @@ Next1:
             LabelControl.Text = LabelControl.Text & "."
             Me.Refresh()
             If iniFile.GetString("AutoCad", "AutoCad.Versions", "False") = "True" Then
-                CheckVersions(ReportList2, FileListErrors2, 1, i)
+                CheckVersions(ReportList2, FileListErrors2, 2, i)
             End If
             'check layers
             LabelControl.Text = LabelControl.Text & "."
@@ -430,7 +430,7 @@ Next2:
             End If
             'check versions
             If iniFile.GetString("AutoCad", "AutoCad.Versions", "False") = "True" Then
-                CheckVersions(ReportList3, FileListErrors3, 1, i)
+                CheckVersions(ReportList3, FileListErrors3, 3, i)
             End If
             'check layers
             LabelControl.Text = LabelControl.Text & "."

@@ -62,8 +62,8 @@ Partial Public Class FormMain
                                 ' When the drawing folder has no backslash left, further "..\"
                                 ' steps leave it as it is, so the result stops climbing instead of
                                 ' failing.
-                                If (InStr(strDocPath, "\") > 0) Then
-                                    strDocPath = strDocPath.Substring(0, strDocPath.LastIndexOf("\"))
+                                If (InStr(strDocPath, System.IO.Path.DirectorySeparatorChar) > 0) Then
+                                    strDocPath = strDocPath.Substring(0, strDocPath.LastIndexOf(System.IO.Path.DirectorySeparatorChar))
                                 End If
                             End While
                             xrefPath = strDocPath & "\" & dummy

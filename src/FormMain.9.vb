@@ -47,7 +47,7 @@ Partial Public Class FormMain
     ''' Flips the high bit of each character except =, [ and ]: codes below &amp;H80 gain &amp;H80,
     ''' codes above lose it, so a second call undoes the first.
     ''' </summary>
-    Private Function SimpleCrypt(ByVal Text As String) As String
+    Friend Shared Function SimpleCrypt(ByVal Text As String) As String
         Dim i As Integer, B As String
         For i = 1 To Len(Text)
             If Asc(Mid$(Text, i, 1)) = &H3D Or Asc(Mid$(Text, i, 1)) = &H5B Or Asc(Mid$(Text, i, 1)) = &H5D Then
@@ -56,7 +56,7 @@ Partial Public Class FormMain
                 If Asc(Mid$(Text, i, 1)) < &H80 Then B = Asc(Mid$(Text, i, 1)) + &H80
                 If Asc(Mid$(Text, i, 1)) > &H80 Then B = Asc(Mid$(Text, i, 1)) - &H80
             End If
-            Mid$(Text, i, 1) = Chr$(B)
+            Mid$(Text, i, 1) = Chr(B)
         Next i
         Return Text
     End Function
