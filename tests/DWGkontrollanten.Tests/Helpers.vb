@@ -2,6 +2,7 @@ Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports DWG_kontrollanten
+Imports Xunit
 
 <Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -110,22 +111,30 @@ Module Helpers
     End Function
 
     ''' <summary>
-    ''' Runs CheckAutoCad as ButtonStart_Click does, on one drawing named A-101.dwg in the given
-    ''' list; gives that file's report and error count.
+    ''' Runs CheckAutoCad as ButtonStart_Click does, with drawing k named A-101.dwg in folder
+    ''' listk and in list k; layers is the layer file beside the rules. Gives each list's first
+    ''' report and error count.
     ''' </summary>
-    Function Content(ByVal rules As String, ByVal drawing As String, Optional ByVal list As Integer = 1) As (Report As String, Errors As Integer)
+    Function Content(ByVal rules As String, ByVal drawings() As String, Optional ByVal layers As String = "") As (Report As String, Errors As Integer)()
         Dim folder As String = NewFolder()
+        WriteFile(folder, "layers.txt", layers)
         Dim form As FormMain = Checker(WriteFile(folder, "rules.ini", "[Checks]" & vbLf & "AutoCad=True" & vbLf & rules))
-        SetField(form, "FileList" & list, New String() {"A-101.dwg"})
-        SetField(form, "FileListAll" & list, New String() {WriteFile(folder, Path.Combine("sub", "A-101.dwg"), drawing)})
-        SetField(form, "FileListErrors" & list, New Integer() {0})
-        SetField(form, "ReportList" & list, New String() {""})
+        For list As Integer = 1 To drawings.Length
+            SetField(form, "FileList" & list, New String() {"A-101.dwg"})
+            SetField(form, "FileListAll" & list, New String() {WriteFile(folder, Path.Combine("list" & list, "A-101.dwg"), drawings(list - 1))})
+            SetField(form, "FileListErrors" & list, New Integer() {0})
+            SetField(form, "ReportList" & list, New String() {""})
+        Next
         Dim host As New TeighaX.OdaHostAppClass
         SetField(form, "odaHost", host)
         SetField(form, "odaApp", host.Application)
         Run(form, "CheckAutoCad")
-        Dim result = (CType(GetField(form, "ReportList" & list), String())(0), CType(GetField(form, "FileListErrors" & list), Integer())(0))
+        Dim results As New List(Of (Report As String, Errors As Integer))
+        For list As Integer = 1 To drawings.Length
+            results.Add((CType(GetField(form, "ReportList" & list), String())(0), CType(GetField(form, "FileListErrors" & list), Integer())(0)))
+        Next
+        Assert.Equal(results.Sum(Function(r) r.Errors), CInt(GetField(form, "noOfglobalErrors")))
         form.Dispose()
-        Return result
+        Return results.ToArray()
     End Function
 End Module
