@@ -42,6 +42,16 @@ Public Class StartTests
         Assert.Equal("False", saved.GetString("Settings", "OnlyErrors", ""))
         Assert.Equal("/tmp/rules.ini", saved.GetString("Settings", "Inifile", ""))
         Assert.Equal("", saved.GetString("Settings", "Folder", "-"))
+
+        ' The first start: no folder and no Settings.ini yet; closing writes them.
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", NewFolder())
+        form = New FormMain
+        form.Show()
+        Assert.False(form.CheckBoxCrypt.Visible Or form.CheckBoxOnlyErrors.Visible)
+        form.Close()
+        Dim written As New IniFile(Path.Combine(Environment.GetEnvironmentVariable("XDG_CONFIG_HOME"), "DWG-kontrollanten", "Settings.ini"), False)
+        Assert.Equal("False", written.GetString("Settings", "JustFolder", ""))
+        Assert.Equal("-", written.GetString("Settings", "Crypt", "-"))
     End Sub
 
     <Fact>
