@@ -73,6 +73,10 @@ Public Class AcadDocument
     Private ReadOnly owner As AcadDocuments
     Private ReadOnly header As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly spaces As New Dictionary(Of String, AcadBlock)(StringComparer.OrdinalIgnoreCase)
+    ' Where the reading stands: the section, the open BLOCK and the INSERT that takes ATTRIBs.
+    Private section As String = ""
+    Private block As AcadBlock
+    Private insert As AcadEntity
 
     Public ReadOnly Property Name As String
     Public ReadOnly Property Path As String
@@ -104,10 +108,6 @@ Public Class AcadDocument
         Next
         ActiveLayout = Layouts.Find(Function(l) UCase(l.Name) <> "MODEL")
     End Sub
-
-    Private section As String = ""
-    Private block As AcadBlock
-    Private insert As AcadEntity
 
     ''' <summary>Takes one object of the file, its type and its group codes, in file order.</summary>
     Private Sub Add(ByVal type As String, ByVal pairs As List(Of KeyValuePair(Of Integer, String)))
