@@ -209,8 +209,8 @@ Partial Public Class FormMain
 
     Private Function GetDirFromPath(ByVal path As String) As String
         Try
-            ' Keeps the trailing "\": "C:\proj\rules.ini" gives "C:\proj\". With no "\" the result
-            ' is "".
+            ' Keeps the trailing separator: "C:\proj\rules.ini" gives "C:\proj\". With no separator
+            ' the result is "".
             GetDirFromPath = path.Substring(0, path.LastIndexOf(System.IO.Path.DirectorySeparatorChar) + 1)
         Catch ex As Exception
             GetDirFromPath = ""
@@ -222,7 +222,7 @@ Partial Public Class FormMain
         Dim i As Integer
         Try
             i = path.LastIndexOf(System.IO.Path.DirectorySeparatorChar)
-            ' With no "\" the index is -1 and this Substring throws, so the function returns ""
+            ' With no separator the index is -1 and this Substring throws, so the function returns ""
             ' instead of the whole path.
             s = path.Substring(0, i)
             GetFileFromPath = path.Substring(i + 1, path.Length - i - 1)
