@@ -387,6 +387,7 @@ Partial Public Class FormMain
 
         End If
 
+        MsgBox(outstring)
         FormReport.ShowDialog()
         ' Cancel leaves without writing anything. Any other result either names the file
         ' automatically or asks for a location.
@@ -437,8 +438,13 @@ Partial Public Class FormMain
         sw.Close()
         fs.Close()
 
-        ' Opens the report with whatever program Windows associates with .html.
-        Process.Start(rep)
+        ' Opens the report with whatever program the desktop associates with .html: on Unix through
+        ' xdg-open (Mono's shell execute cannot open a document), elsewhere through Windows.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", """" & rep & """")
+        Else
+            Process.Start(rep)
+        End If
 
     End Sub
 
