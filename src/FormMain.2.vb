@@ -403,9 +403,9 @@ Partial Public Class FormMain
             If folder = "" Then
                 folder = "c:\temp"
             End If
-            ' "hh" is the 12-hour clock, so 14:05:09 gives "-020509", the same as 02:05:09 on that
-            ' date. FileMode.Create below replaces an existing file of that name.
-            report = System.IO.Path.Combine(folder, Format(fileNow, "yyMMdd-hhmmss") & ".html")
+            ' "HH" is the 24-hour clock, so 14:05:09 gives "-140509". FileMode.Create below
+            ' replaces an existing file of that name.
+            report = System.IO.Path.Combine(folder, Format(fileNow, "yyMMdd-HHmmss") & ".html")
         Else
             If SaveFileDialog2.ShowDialog() <> DialogResult.OK Then Exit Sub
             folder = GetDirFromPath(SaveFileDialog2.FileName)

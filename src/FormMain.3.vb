@@ -252,10 +252,9 @@ Partial Public Class FormMain
             Dim fileOK As Boolean
             FileSearch(topDir)
 
-            ' Files are compared one by one only when the disk list is longer than the three group
-            ' lists together. With equal or fewer entries, nothing is reported here even if the
-            ' names differ.
-            If FileListAll1.Length + FileListAll2.Length + FileListAll3.Length < FileListFromFilesystem.Length Then
+            ' Every file on disk is compared with the three group lists, since the lists may
+            ' share entries and their lengths tell nothing.
+            If FileListFromFilesystem.Length > 0 Then
                 For i = 0 To FileListFromFilesystem.Length - 1
                     fileOK = False
                     For j = 0 To FileListAll1.Length - 1
@@ -296,7 +295,7 @@ Partial Public Class FormMain
 
                     End If
                 Next
-                htmlString &= "<br><br>"
+                If errcount > 0 Then htmlString &= "<br><br>"
             End If
 
         End If

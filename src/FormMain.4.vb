@@ -569,7 +569,7 @@ Next3:
                     odaHost.OriginalFileType(odaApp.ActiveDocument, cVersion)
                     eString = "<tr><td class=""nmiddle""><b>Minimiversion, AutoCad</b></td>"
                     ' Both values must convert with CInt. Any exception in the lookup or the
-                    ' conversion is swallowed here, and no error is counted.
+                    ' conversion is reported as a failed check and counts one error.
                     If CInt(cMinVersion) > CInt(cVersion) Then
                         ' An optional Description text is put in brackets in the failure message.
                         [cType] = iniFile.GetString("AutoCad.Versions.Minversion.F" & iList, "Description", "")
@@ -593,6 +593,9 @@ Next3:
 
                     End If
                 Catch ex As Exception
+                    eString = "<tr><td class=""nmiddle""><b>Minimiversion, AutoCad</b></td><td class=""wmiddle""><font color=red>" & _
+                        "<img src=cancel.gif>Kontrollen kunde inte genomföras.</font></td></tr>"
+                    eLoop = eLoop + 1
                 End Try
             End If
         End If
@@ -660,6 +663,9 @@ Next3:
                 End If
 
             Catch ex As Exception
+                eString = "<tr><td class=""nmiddle""><b>Tillåtna versioner, AutoCad</b></td><td class=""wmiddle""><font color=red>" & _
+                    "<img src=cancel.gif>Kontrollen kunde inte genomföras.</font></td></tr>"
+                eLoop = eLoop + 1
             End Try
 
         End If

@@ -268,6 +268,12 @@ Partial Public Class FormMain
                 Next
 
             Catch ex As Exception
+                If errors = 0 Then
+                    FontList = FontList & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Kontrollen kunde inte genomföras"
+                    errors = errors + 1
+                Else
+                    FontList = FontList & " (kontrollen avbröts)"
+                End If
             End Try
 
             If errors = 0 Then
@@ -302,7 +308,7 @@ Partial Public Class FormMain
                 sTolerance = iniFile.GetString("AutoCad.Text.Size.F" & CStr(iList), "Tolerance", "0")
                 ' txtSize holds the tolerance, not a text size. CDbl parses with the current
                 ' culture. A value it cannot parse throws into the Catch before any entity is
-                ' read, so the row reports all sizes approved.
+                ' read, so the row reports that the check could not be carried through.
                 txtSize = CDbl(sTolerance)
 
                 'Hämta fontstorlekarna för de olika objekten av typen Text
@@ -333,7 +339,8 @@ Partial Public Class FormMain
                                     ' The test is inclusive. Size 2.5 against listed "2.0" with
                                     ' tolerance 0.5 gives a difference of 0.5, which passes. With
                                     ' the default tolerance of 0 only exact matches pass. A
-                                    ' non-numeric list entry throws and ends the whole check.
+                                    ' non-numeric list entry throws and ends the whole check,
+                                    ' which the row then reports.
                                     If System.Math.Abs(txtSizeObj - CDbl(sTmp)) <= txtSize Then
                                         found = True
                                     End If
@@ -453,6 +460,12 @@ Partial Public Class FormMain
                 Next
 
             Catch ex As Exception
+                If errors = 0 Then
+                    FontList = FontList & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Kontrollen kunde inte genomföras"
+                    errors = errors + 1
+                Else
+                    FontList = FontList & " (kontrollen avbröts)"
+                End If
             End Try
 
             If errors = 0 Then

@@ -174,7 +174,7 @@ Partial Public Class FormMain
                 ' layouts. With Maximum 2 and Model plus three layouts, Count is 4 and 3 > 2
                 ' fails. Maximum must be an integer string, and no Try surrounds this conversion.
                 If CType(CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Layouts.Count - 1, Integer) > CType(MaximumNumber, Integer) Then
-                    sReportTemp = sReportTemp & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Filen har för många layouter (" & CStr(CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Layouts.Count) & ").</font></td></tr>"
+                    sReportTemp = sReportTemp & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Filen har för många layouter (" & CStr(CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Layouts.Count - 1) & ").</font></td></tr>"
                     noOfErrors = noOfErrors + 1
                 Else
                     sReportTemp = sReportTemp & "<td class=""wmiddle""><font color=green><img src=ok.gif>Filen har ett godkänt antal layouter.</font></td></tr>"
@@ -244,7 +244,7 @@ Partial Public Class FormMain
                     Dim tempCurrentTileMode As Object
                     ' TILEMODE is 1 when the drawing was saved with model space active and 0 with
                     ' a layout active. Any exception from here on, including a non-integer
-                    ' Tilemode in the ini, is caught and counts no error.
+                    ' Tilemode in the ini, is caught and counts one error.
                     tempCurrentTileMode = CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.GetVariable("TILEMODE")
                     'Then set label for what the ini-file states
                     If CType(ThisTileMode, Integer) = 0 Then
@@ -260,6 +260,8 @@ Partial Public Class FormMain
                         sReportTemp = sReportTemp & "<td class=""wmiddle""><font color=green><img src=ok.gif>Ja</font></td></tr>"
                     End If
                 Catch ex As Exception
+                    sReportTemp = "<tr><td class=""nmiddle""><b>Sparad i Model/Layout</b></td><td class=""wmiddle""><font color=red><img src=cancel.gif>Kontrollen kunde inte genomföras.</font></td></tr>"
+                    noOfErrors = noOfErrors + 1
                 End Try
             End If
             If (sReportTemp <> "") Then
@@ -294,8 +296,8 @@ Partial Public Class FormMain
             tolerance = CType(iniFile.GetString("AutoCad.Format.F" & CStr(iList), "Tolerance", "0"), Integer)
             sModelToBeChecked = iniFile.GetString("AutoCad.Format.F" & CStr(iList), "Model", "True")
             sLayoutsToBeChecked = iniFile.GetString("AutoCad.Format.F" & CStr(iList), "Layout", "True")
-            ' An exception ends the loop over layouts. Errors found before it still count, and
-            ' later layouts go unchecked.
+            ' An exception ends the loop over layouts. Errors found before it still count, later
+            ' layouts go unchecked, and the row reports the check as not carried through.
             Try
                 For Each oLayout In CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Layouts
                     If ((sModelToBeChecked = "True" And UCase(oLayout.Name) = "MODEL") Or (sLayoutsToBeChecked = "True" And UCase(oLayout.Name) <> "MODEL")) Then
@@ -336,6 +338,12 @@ Partial Public Class FormMain
                     End If
                 Next
             Catch ex As Exception
+                If noOfErrors = 0 Then
+                    sReportTemp = sReportTemp & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Kontrollen kunde inte genomföras"
+                    noOfErrors = noOfErrors + 1
+                Else
+                    sReportTemp = sReportTemp & " (kontrollen avbröts)"
+                End If
             End Try
             If noOfErrors = 0 Then
                 sReportTemp = sReportTemp & "<td class=""wmiddle""><font color=green><img src=ok.gif>Samtliga layouter i godkänt format.</font></td></tr>"
@@ -509,9 +517,9 @@ Partial Public Class FormMain
                     sLookFor = iniFile.GetString("AutoCad.Attributes.F" & CStr(iList), CStr(AttributeList), "")
                 Loop
             Next
-            ' This row adds nothing to noOfErrors, so with ShowAll off it is not written.
             If (ThisBlockLookedFor = False) Then
                 sReportTemp = "<tr><td class=""nmiddle""><b>Attribut i blocket</b></td><td class=""wmiddle""><font color=red><img src=cancel.gif>Hittade inget block att kontrollera attribut på.</font></td></tr>"
+                noOfErrors = noOfErrors + 1
             Else
                 sReportTemp = "<tr><td class=""nmiddle""><b>Attribut i blocket</b></td><td class=""wmiddle"">" & sReportTemp & "</td></tr>"
             End If

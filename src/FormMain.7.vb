@@ -141,7 +141,7 @@ Partial Public Class FormMain
                                             If Not Exists Then
                                                 If tmpAttrValueErr = "" Then tmpAttrValueErr = "<u>" & WebUtility.HtmlEncode(xLayoutError.Name) & ", " & WebUtility.HtmlEncode(tmpBlockRef.Name) & ":</u>"
                                                 tmpAttrValueErr = tmpAttrValueErr & "<br>"
-                                                tmpAttrValueErr = tmpAttrValueErr & "<font color=red><img src=cancel.gif>" & tmpAttrField & " hittades ej."
+                                                tmpAttrValueErr = tmpAttrValueErr & "<font color=red><img src=cancel.gif>" & tmpAttrField & " hittades ej.</font>"
                                                 If iLayoutErrors = 0 Then iLayoutErrors = iLayoutErrors + 1
                                             End If
                                         End If

@@ -359,11 +359,11 @@ lblAfter:
                     End If
                 End If
             Catch ex As Exception
-
+                CheckReport = CheckReport & "<td class=" & Chr(34) & "wmiddle" & Chr(34) & "><font color=red><img src=cancel.gif>Kontrollen kunde inte genomföras.</font></td></tr>"
+                nSubErrorsTemp = nSubErrorsTemp + 1
             End Try
 
-            ' Any exception while reading INSUNITS or parsing the setting is swallowed, and the
-            ' check then counts no error.
+            ' Any exception while reading INSUNITS or parsing the setting counts one error.
             If Not nSubErrorsTemp = 0 Or ShowAll = True Then
                 ReportList(iPos) = ReportList(iPos) + CheckReport
             End If
@@ -429,7 +429,8 @@ lblAfter:
                     CheckReport = CheckReport & "<td class=" & Chr(34) & "wmiddle" & Chr(34) & "><font color=green><img src=ok.gif>Godkänd linjeskala.</font></td></tr>"
                 End If
             Catch ex As Exception
-
+                CheckReport = CheckReport & "<td class=" & Chr(34) & "wmiddle" & Chr(34) & "><font color=red><img src=cancel.gif>Kontrollen kunde inte genomföras.</font></td></tr>"
+                nSubErrorsTemp = nSubErrorsTemp + 1
             End Try
 
             If Not nSubErrorsTemp = 0 Or ShowAll = True Then

@@ -155,6 +155,10 @@ Tolerance=0.5
         Assert.Equal(2, wrong.Errors)
         Assert.Contains("Hittade följande ej godkända fonter: romans.", wrong.Report)
         Assert.Contains("Hittade följande ej godkända fontstorlekar: 3.5, 5.", wrong.Report)
+        ' A size the rules give in a form that is no number stops the check, and the row says so.
+        Dim unreadable = Content(rules.Replace("1=2.5", "1=2.5 mm"), {Dxf(Header(), styles, "ENTITIES|0|TEXT|7|Standard|40|3.5", sheets)})(0)
+        Assert.Equal(1, unreadable.Errors)
+        Assert.Contains("Fontstorlekar (godkända)</b></td><td class=""wmiddle""><font color=red><img src=cancel.gif>Kontrollen kunde inte genomföras.", unreadable.Report)
     End Sub
 
     <Fact>
@@ -172,6 +176,9 @@ Model=False
         Dim wrong = Content(rules, {Dxf(Header(), Layouts("Model,0,0", "Layout1,297,420", "Layout2,594,420"))})(0)
         Assert.Equal(1, wrong.Errors)
         Assert.Contains("Följande layouter är i fel format: Layout1.", wrong.Report)
+        Dim unreadable = Content(rules.Replace("2=594,420", "2=594,420mm"), {Dxf(Header(), Layouts("Model,0,0", "Layout1,420,297"))})(0)
+        Assert.Equal(1, unreadable.Errors)
+        Assert.Contains("Format (pappersstorlek)</b></td><td class=""wmiddle""><font color=red><img src=cancel.gif>Kontrollen kunde inte genomföras.", unreadable.Report)
     End Sub
 
     <Fact>
@@ -236,7 +243,7 @@ Maximum=1"
         Assert.Equal(0, Content(rules, {Dxf(Header(), Layouts("Model,0,0", "A-101,420,297"))})(0).Errors)
         Dim wrong = Content(rules, {Dxf(Header(), Layouts("Model,0,0", "Layout1,420,297", "Layout2,420,297"))})(0)
         Assert.Equal(2, wrong.Errors)
-        Assert.Contains("Filen har för många layouter (3).", wrong.Report)
+        Assert.Contains("Filen har för många layouter (2).", wrong.Report)
         Assert.Contains("Ingen layout matchar filnamnet.", wrong.Report)
     End Sub
 

@@ -76,6 +76,15 @@ Description=Detalj"
             Assert.Contains("<img src=cancel.gif>bad.dwg<", doubles)
             Assert.Equal(5, GetField(form, "noOfglobalErrors"))
         End Using
+
+        ' Lists that share folders hold more entries than the disk has files; the stray file is
+        ' still found.
+        WriteFile(top, "list2.txt", "/Ritn/Sektion/" & vbLf & "/Ritn/Plan/" & vbLf & "/Ritn/Old/")
+        Using form = Checker(rulesFile)
+            Run(form, "LoadFoldersAndFiles", top, False, 0)
+            Run(form, "CheckFiles", top, False, 0)
+            Assert.Contains("<img src=cancel.gif>" & top & "/Other/stray.dwg</font>", CStr(GetField(form, "htmlString")))
+        End Using
     End Sub
 
     ''' <summary>Folder mode with check 3 chosen: the folder's files go to group 3 alone, judged by Files.Name.F3.</summary>
