@@ -326,7 +326,7 @@ Partial Public Class FormMain
                         BlockNames(BlockNames.Length - 1) = iBlock
                     End If
                     iBlock = iBlock + 1
-                    tmpBlockName = iniFile.GetString("AutoCad.Frame.F" & iList, CStr(iBlock), "")
+                    tmpBlockName = iniFile.GetString("AutoCad.Frame.F" & iList, iBlock, "")
                 Loop
             Next
             If BlockNames.Length = 0 Then

@@ -28,8 +28,8 @@ Partial Public Class FormMain
             sReportTemp = sReportTemp & "<tr><td class=""nmiddle""><b>Lager (obligatoriska)</b></td>"
             For iLayer = 0 To LayerListIni.Length - 1
                 bLayerFound = False
-                For i = 0 To CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Layers.Count - 1
-                    sLayername = CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Layers.Item(i).Name
+                For i = 0 To odaApp.ActiveDocument.Layers.Count - 1
+                    sLayername = odaApp.ActiveDocument.Layers.Item(i).Name
                     ' Names containing "|" never match, so layers that come from an external
                     ' reference are not counted. The comparison with the ini name is
                     ' case-sensitive.
@@ -64,14 +64,14 @@ Partial Public Class FormMain
             noOfglobalErrors = noOfglobalErrors + noOfErrors
 
             'Mandatory: Closed polygons
-            If iniFile.GetString("AutoCad.Layers", "AutoCad.Layers.MandatoryPolygons.F" & CStr(iList), "False") = "True" Then
+            If iniFile.GetString("AutoCad.Layers", "AutoCad.Layers.MandatoryPolygons.F" & iList, "False") = "True" Then
                 noOfErrors = 0
                 sReportTemp = ""
                 sReportTemp = sReportTemp & "<tr><td class=""nmiddle""><b>Lager (polygoner)</b></td>"
                 For iLayer = 0 To LayerListIni.Length - 1
                     bLayerFound = False
-                    For i = 0 To CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Layers.Count - 1
-                        sLayername = CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Layers.Item(i).Name
+                    For i = 0 To odaApp.ActiveDocument.Layers.Count - 1
+                        sLayername = odaApp.ActiveDocument.Layers.Item(i).Name
                         If ((InStr(sLayername, "|") = 0) AndAlso (sLayername = LayerListIni(iLayer))) Then
                             bLayerFound = True
                             Exit For
@@ -82,7 +82,7 @@ Partial Public Class FormMain
                     If (bLayerFound = True) Then
                         bPolygonFound = False
                         bOpenPolygonFound = False
-                        For Each oEntObj In CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.ModelSpace
+                        For Each oEntObj In odaApp.ActiveDocument.ModelSpace
                             If (oEntObj.ObjectName = "AcDbPolyline") Then
                                 opl = CType(oEntObj, TeighaX.IAcadLWPolyline)
                                 ' Uses the drawing's own layer name and ignores case.
@@ -131,13 +131,13 @@ Partial Public Class FormMain
         Dim noOfErrors As Integer = 0
         Dim sReportTemp As String = ""
 
-        If iniFile.GetString("AutoCad.Layers", "AutoCad.Layers.Active.F" & CStr(iList), "False") = "True" Then
-            MandatoryLayerActive = iniFile.GetString("AutoCad.Layers.Active.F" & CStr(iList), "Layer", "")
+        If iniFile.GetString("AutoCad.Layers", "AutoCad.Layers.Active.F" & iList, "False") = "True" Then
+            MandatoryLayerActive = iniFile.GetString("AutoCad.Layers.Active.F" & iList, "Layer", "")
             If MandatoryLayerActive <> "" Then
                 'We have to check - ignore here if nothing is declared in the ini-file!
                 sReportTemp = "<tr><td class=""nmiddle""><b>Lager (aktivt)</b></td>"
-                If CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.ActiveLayer.Name <> MandatoryLayerActive Then
-                    sReportTemp = sReportTemp & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Filen har felaktigt aktivt lager (" & CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.ActiveLayer.Name & ").</font></td></tr>"
+                If odaApp.ActiveDocument.ActiveLayer.Name <> MandatoryLayerActive Then
+                    sReportTemp = sReportTemp & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Filen har felaktigt aktivt lager (" & odaApp.ActiveDocument.ActiveLayer.Name & ").</font></td></tr>"
                     noOfErrors = noOfErrors + 1
                 Else
                     sReportTemp = sReportTemp & "<td class=""wmiddle""><font color=green><img src=ok.gif>Filen har godkänt aktivt lager.</font></td></tr>"
@@ -164,8 +164,8 @@ Partial Public Class FormMain
         Dim noOfErrors As Integer = 0
         Dim sReportTemp As String = ""
 
-        If iniFile.GetString("AutoCad.Layouts", "AutoCad.Layouts.Maximum.F" & CStr(iList), "False") = "True" Then
-            MaximumNumber = iniFile.GetString("AutoCad.Layouts.Maximum.F" & CStr(iList), "Maximum", "")
+        If iniFile.GetString("AutoCad.Layouts", "AutoCad.Layouts.Maximum.F" & iList, "False") = "True" Then
+            MaximumNumber = iniFile.GetString("AutoCad.Layouts.Maximum.F" & iList, "Maximum", "")
             ' An empty Maximum writes no row.
             If MaximumNumber <> "" Then
                 'We have to check - ignore here if nothing is declared in the ini-file!
@@ -173,8 +173,8 @@ Partial Public Class FormMain
                 ' The Layouts collection includes Model, so Count - 1 is the number of paper
                 ' layouts. With Maximum 2 and Model plus three layouts, Count is 4 and 3 > 2
                 ' fails. Maximum must be an integer string, and no Try surrounds this conversion.
-                If CType(CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Layouts.Count - 1, Integer) > CType(MaximumNumber, Integer) Then
-                    sReportTemp = sReportTemp & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Filen har för många layouter (" & CStr(CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Layouts.Count - 1) & ").</font></td></tr>"
+                If odaApp.ActiveDocument.Layouts.Count - 1 > CType(MaximumNumber, Integer) Then
+                    sReportTemp = sReportTemp & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Filen har för många layouter (" & (odaApp.ActiveDocument.Layouts.Count - 1) & ").</font></td></tr>"
                     noOfErrors = noOfErrors + 1
                 Else
                     sReportTemp = sReportTemp & "<td class=""wmiddle""><font color=green><img src=ok.gif>Filen har ett godkänt antal layouter.</font></td></tr>"
@@ -200,10 +200,10 @@ Partial Public Class FormMain
         Dim oLayout As TeighaX.IAcadLayout
         Dim found As Boolean
 
-        If iniFile.GetString("AutoCad.Layouts", "AutoCad.Layouts.Filename.F" & CStr(iList), "False") = "True" Then
+        If iniFile.GetString("AutoCad.Layouts", "AutoCad.Layouts.Filename.F" & iList, "False") = "True" Then
             sReportTemp = "<tr><td class=""nmiddle""><b>Layoutnamn = filnamn</b></td>"
-            For Each oLayout In CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Layouts
-                sFileNameOnlyNoExtension = CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Name
+            For Each oLayout In odaApp.ActiveDocument.Layouts
+                sFileNameOnlyNoExtension = odaApp.ActiveDocument.Name
                 ' Assumes the document name ends in a four-character extension, so "A-101.dwg"
                 ' becomes "A-101". A name shorter than four characters throws.
                 sFileNameOnlyNoExtension = sFileNameOnlyNoExtension.Substring(0, sFileNameOnlyNoExtension.Length - 4)
@@ -235,8 +235,8 @@ Partial Public Class FormMain
         Dim noOfErrors As Integer = 0
         Dim sReportTemp As String = ""
 
-        If iniFile.GetString("AutoCad.Mode", "AutoCad.Mode.F" & CStr(iList), "False") = "True" Then
-            ThisTileMode = iniFile.GetString("AutoCad.Mode.F" & CStr(iList), "Tilemode", "")
+        If iniFile.GetString("AutoCad.Mode", "AutoCad.Mode.F" & iList, "False") = "True" Then
+            ThisTileMode = iniFile.GetString("AutoCad.Mode.F" & iList, "Tilemode", "")
             If ThisTileMode <> "" Then
                 'We have to check - ignore here if nothing is declared in the ini-file!
                 Try
@@ -245,7 +245,7 @@ Partial Public Class FormMain
                     ' TILEMODE is 1 when the drawing was saved with model space active and 0 with
                     ' a layout active. Any exception from here on, including a non-integer
                     ' Tilemode in the ini, is caught and counts one error.
-                    tempCurrentTileMode = CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.GetVariable("TILEMODE")
+                    tempCurrentTileMode = odaApp.ActiveDocument.GetVariable("TILEMODE")
                     'Then set label for what the ini-file states
                     If CType(ThisTileMode, Integer) = 0 Then
                         sReportTemp = "<tr><td class=""nmiddle""><b>Sparad i Layout</b></td>"
@@ -291,15 +291,15 @@ Partial Public Class FormMain
         Dim oLayout As TeighaX.IAcadLayout
         Dim sReportTemp As String = ""
 
-        If iniFile.GetString("AutoCad.Format", "AutoCad.Format.F" & CStr(iList), "False") = "True" Then
+        If iniFile.GetString("AutoCad.Format", "AutoCad.Format.F" & iList, "False") = "True" Then
             sReportTemp = "<tr><td class=""nmiddle""><b>Format (pappersstorlek)</b></td>"
-            tolerance = CType(iniFile.GetString("AutoCad.Format.F" & CStr(iList), "Tolerance", "0"), Integer)
-            sModelToBeChecked = iniFile.GetString("AutoCad.Format.F" & CStr(iList), "Model", "True")
-            sLayoutsToBeChecked = iniFile.GetString("AutoCad.Format.F" & CStr(iList), "Layout", "True")
+            tolerance = CType(iniFile.GetString("AutoCad.Format.F" & iList, "Tolerance", "0"), Integer)
+            sModelToBeChecked = iniFile.GetString("AutoCad.Format.F" & iList, "Model", "True")
+            sLayoutsToBeChecked = iniFile.GetString("AutoCad.Format.F" & iList, "Layout", "True")
             ' An exception ends the loop over layouts. Errors found before it still count, later
             ' layouts go unchecked, and the row reports the check as not carried through.
             Try
-                For Each oLayout In CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Layouts
+                For Each oLayout In odaApp.ActiveDocument.Layouts
                     If ((sModelToBeChecked = "True" And UCase(oLayout.Name) = "MODEL") Or (sLayoutsToBeChecked = "True" And UCase(oLayout.Name) <> "MODEL")) Then
                         'Start of checking for this layout:
                         oLayout.GetPaperSize(pX, pY)
@@ -307,7 +307,7 @@ Partial Public Class FormMain
                         ' Allowed formats are keys "1", "2", ... in the F<iList> section, and the
                         ' first empty or missing key ends the list. With no entries, every checked
                         ' layout fails.
-                        sFormatToBeChecked = iniFile.GetString("AutoCad.Format.F" & CStr(iList), CStr(iPaper), "")
+                        sFormatToBeChecked = iniFile.GetString("AutoCad.Format.F" & iList, iPaper, "")
                         correctFormat = False
                         Do While (sFormatToBeChecked <> "")
                             'Do for all the allowed formats
@@ -325,7 +325,7 @@ Partial Public Class FormMain
                                 End If
                             End If
                             iPaper = iPaper + 1
-                            sFormatToBeChecked = iniFile.GetString("AutoCad.Format.F" & CStr(iList), CStr(iPaper), "")
+                            sFormatToBeChecked = iniFile.GetString("AutoCad.Format.F" & iList, iPaper, "")
                         Loop
                         If correctFormat = False Then
                             If noOfErrors = 0 Then
@@ -370,18 +370,18 @@ Partial Public Class FormMain
         Dim blknext As TeighaX.IAcadBlock
         Dim sReportTemp As String = ""
 
-        If iniFile.GetString("AutoCad.Blocktype", "AutoCad.Blocktype.F" & CStr(iList), "False") = "True" Then
+        If iniFile.GetString("AutoCad.Blocktype", "AutoCad.Blocktype.F" & iList, "False") = "True" Then
             TypeOfBlockFound = False
             BlockList = 1
-            sLookFor = iniFile.GetString("AutoCad.Blocktype.F" & CStr(iList), CStr(BlockList), "")
+            sLookFor = iniFile.GetString("AutoCad.Blocktype.F" & iList, BlockList, "")
             Do While sLookFor <> ""
                 'Do for all the mandatory blocks
-                For Each blknext In CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Blocks
+                For Each blknext In odaApp.ActiveDocument.Blocks
                     If (UCase(sLookFor) = UCase(blknext.Name)) Then
                         TypeOfBlockFound = True
                         ' Type is read from key "<n>.Type". An empty value, or any value other
                         ' than XREF or INSERT in any case, skips the block.
-                        sTypeOfBlock = iniFile.GetString("AutoCad.Blocktype.F" & CStr(iList), CStr(BlockList) & ".Type", "")
+                        sTypeOfBlock = iniFile.GetString("AutoCad.Blocktype.F" & iList, BlockList & ".Type", "")
                         If (sTypeOfBlock <> "") Then
                             If UCase(sTypeOfBlock) = "XREF" Then
                                 ' Lines for successive blocks are separated by <br>, and the whole
@@ -420,7 +420,7 @@ Partial Public Class FormMain
                     End If
                 Next
                 BlockList = BlockList + 1
-                sLookFor = iniFile.GetString("AutoCad.Blocktype.F" & CStr(iList), CStr(BlockList), "")
+                sLookFor = iniFile.GetString("AutoCad.Blocktype.F" & iList, BlockList, "")
             Loop
             ' This is True only when none of the listed blocks exist, including when the list is
             ' empty. A single missing block among found ones is not reported.
@@ -454,15 +454,15 @@ Partial Public Class FormMain
         Dim sReportTemp As String = ""
         Dim TagStringInIni As String
 
-        If iniFile.GetString("AutoCad.Attributes", "AutoCad.Attributes.F" & CStr(iList), "False") = "True" Then
+        If iniFile.GetString("AutoCad.Attributes", "AutoCad.Attributes.F" & iList, "False") = "True" Then
             ThisBlockLookedFor = False
             ' The outer loop runs over the drawing's block definitions and the inner one over the
             ' ini list, so each listed name is tried against every definition. Attributes are
             ' looked up in the definition, not in inserted references.
-            For Each blknext In CType(odaApp, TeighaX.IAcadApplication).ActiveDocument.Blocks
+            For Each blknext In odaApp.ActiveDocument.Blocks
                 'First, go through list of blocks from ini and find this block
                 AttributeList = 1
-                sLookFor = iniFile.GetString("AutoCad.Attributes.F" & CStr(iList), CStr(AttributeList), "")
+                sLookFor = iniFile.GetString("AutoCad.Attributes.F" & iList, AttributeList, "")
                 ' Block names are keys "1", "2", ... and the tags for block n are "n.Value.1",
                 ' "n.Value.2", ... Each list ends at the first empty key.
                 Do While sLookFor <> ""
@@ -473,7 +473,7 @@ Partial Public Class FormMain
                             sReportTemp = sReportTemp & "<br>"
                         End If
                         ValueList = 1
-                        sValueInIni = iniFile.GetString("AutoCad.Attributes.F" & CStr(iList), CStr(AttributeList) & ".Value." & CStr(ValueList), "")
+                        sValueInIni = iniFile.GetString("AutoCad.Attributes.F" & iList, AttributeList & ".Value." & ValueList, "")
                         ' Starts True so that a listed block with no tags configured is reported
                         ' as ok.
                         FoundValue = True
@@ -503,7 +503,7 @@ Partial Public Class FormMain
                                 Exit Do
                             Else
                                 ValueList = ValueList + 1
-                                sValueInIni = iniFile.GetString("AutoCad.Attributes.F" & CStr(iList), CStr(AttributeList) & ".Value." & CStr(ValueList), "")
+                                sValueInIni = iniFile.GetString("AutoCad.Attributes.F" & iList, AttributeList & ".Value." & ValueList, "")
                             End If
                         Loop
                         If FoundValue = True Then
@@ -514,7 +514,7 @@ Partial Public Class FormMain
                         End If
                     End If
                     AttributeList = AttributeList + 1
-                    sLookFor = iniFile.GetString("AutoCad.Attributes.F" & CStr(iList), CStr(AttributeList), "")
+                    sLookFor = iniFile.GetString("AutoCad.Attributes.F" & iList, AttributeList, "")
                 Loop
             Next
             If (ThisBlockLookedFor = False) Then

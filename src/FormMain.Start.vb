@@ -219,7 +219,7 @@ Partial Public Class FormMain
         Dim maxFilesWarning As Integer = CInt(maxFilesWarningstring)
 
         If FileListAll1.Length + FileListAll2.Length + FileListAll3.Length > maxFilesWarning Then
-            If MsgBox("Antal filer som kommer att kontrolleras är " & CStr(FileListAll1.Length + FileListAll2.Length + FileListAll3.Length) & ". Det ta kan ta lång tid och belasta datorn. Vill du fortsätta?", MsgBoxStyle.OkCancel) <> MsgBoxResult.Ok Then
+            If MsgBox("Antal filer som kommer att kontrolleras är " & (FileListAll1.Length + FileListAll2.Length + FileListAll3.Length) & ". Det ta kan ta lång tid och belasta datorn. Vill du fortsätta?", MsgBoxStyle.OkCancel) <> MsgBoxResult.Ok Then
                 ProgressBar1.Value = 0
                 Exit Sub
             End If
@@ -319,27 +319,27 @@ Partial Public Class FormMain
             ' read by the same index as its FileListAll array, so it must be at least as long.
             For i = 0 To FileListAll1.Length - 1
                 ' The link target is the encoded file name used as an in-page anchor.
-                htmlString &= "<tr><td class=""mini"" align=middle>" & CStr(i + 1) & "<td class=""wide""><a href=""#" & System.Net.WebUtility.HtmlEncode(FileListAll1(i)) & """>" & System.Net.WebUtility.HtmlEncode(FileListAll1(i)) & "</a></td><td class=""narrow"" align=middle>" & CStr(FileListErrors1(i)) & "</td></tr>"
+                htmlString &= "<tr><td class=""mini"" align=middle>" & (i + 1) & "<td class=""wide""><a href=""#" & System.Net.WebUtility.HtmlEncode(FileListAll1(i)) & """>" & System.Net.WebUtility.HtmlEncode(FileListAll1(i)) & "</a></td><td class=""narrow"" align=middle>" & FileListErrors1(i) & "</td></tr>"
                 j = i + 1
             Next
             For i = 0 To FileListAll2.Length - 1
                 j += 1
-                htmlString &= "<tr><td class=""mini"" align=middle>" & CStr(j) & "<td class=""wide""><a href=""#" & System.Net.WebUtility.HtmlEncode(FileListAll2(i)) & """>" & System.Net.WebUtility.HtmlEncode(FileListAll2(i)) & "</a></td><td class=""narrow"" align=middle>" & CStr(FileListErrors2(i)) & "</td></tr>"
+                htmlString &= "<tr><td class=""mini"" align=middle>" & j & "<td class=""wide""><a href=""#" & System.Net.WebUtility.HtmlEncode(FileListAll2(i)) & """>" & System.Net.WebUtility.HtmlEncode(FileListAll2(i)) & "</a></td><td class=""narrow"" align=middle>" & FileListErrors2(i) & "</td></tr>"
             Next
             For i = 0 To FileListAll3.Length - 1
                 j += 1
-                htmlString &= "<tr><td class=""mini"" align=middle>" & CStr(j) & "<td class=""wide""><a href=""#" & System.Net.WebUtility.HtmlEncode(FileListAll3(i)) & """>" & System.Net.WebUtility.HtmlEncode(FileListAll3(i)) & "</a></td><td class=""narrow"" align=middle>" & CStr(FileListErrors3(i)) & "</td></tr>"
+                htmlString &= "<tr><td class=""mini"" align=middle>" & j & "<td class=""wide""><a href=""#" & System.Net.WebUtility.HtmlEncode(FileListAll3(i)) & """>" & System.Net.WebUtility.HtmlEncode(FileListAll3(i)) & "</a></td><td class=""narrow"" align=middle>" & FileListErrors3(i) & "</td></tr>"
             Next
             htmlString &= "</table><br>"
 
             For i = 0 To ReportList1.Length - 1
-                htmlString &= CStr(ReportList1(i))
+                htmlString &= ReportList1(i)
             Next
             For i = 0 To ReportList2.Length - 1
-                htmlString &= CStr(ReportList2(i))
+                htmlString &= ReportList2(i)
             Next
             For i = 0 To ReportList3.Length - 1
-                htmlString &= CStr(ReportList3(i))
+                htmlString &= ReportList3(i)
             Next
 
             ProgressBar3.Value = 100
@@ -372,14 +372,14 @@ Partial Public Class FormMain
 
             If iniFile.GetString("Checks", "Folders", "False") = "True" And (iniFile.GetString("Checks", "Files", "False") = "True" Or iniFile.GetString("Checks", "AutoCad", "False") = "True") Then
                 If RadioButtonFolder.Checked Then
-                    outstring = CStr(noOfglobalErrors) & " fel kunde hittas på totalt " & (FileList1.Length + FileList2.Length + FileList3.Length) & " fil(er)."
+                    outstring = noOfglobalErrors & " fel kunde hittas på totalt " & (FileList1.Length + FileList2.Length + FileList3.Length) & " fil(er)."
                 Else
-                    outstring = CStr(noOfglobalErrors) & " fel kunde hittas på totalt " & (FileList1.Length + FileList2.Length + FileList3.Length) & " fil(er) och " & DirListFromFilesystem.Length & " katalog(er)."
+                    outstring = noOfglobalErrors & " fel kunde hittas på totalt " & (FileList1.Length + FileList2.Length + FileList3.Length) & " fil(er) och " & DirListFromFilesystem.Length & " katalog(er)."
                 End If
             ElseIf iniFile.GetString("Checks", "Folders", "False") <> "True" And (iniFile.GetString("Checks", "Files", "False") = "True" Or iniFile.GetString("Checks", "AutoCad", "False") = "True") Then
-                outstring = CStr(noOfglobalErrors) & " fel kunde hittas på totalt " & (FileList1.Length + FileList2.Length + FileList3.Length) & " fil(er)."
+                outstring = noOfglobalErrors & " fel kunde hittas på totalt " & (FileList1.Length + FileList2.Length + FileList3.Length) & " fil(er)."
             ElseIf iniFile.GetString("Checks", "Folders", "False") = "True" And iniFile.GetString("Checks", "Files", "False") <> "True" And iniFile.GetString("Checks", "AutoCad", "False") <> "True" Then
-                outstring = CStr(noOfglobalErrors) & " fel kunde hittas på totalt " & DirListFromFilesystem.Length & " katalog(er)."
+                outstring = noOfglobalErrors & " fel kunde hittas på totalt " & DirListFromFilesystem.Length & " katalog(er)."
             Else
                 MsgBox("Enligt kravspecifikationen ska ingen kontroll utföras. Kontrollen avbryts.")
                 Exit Sub

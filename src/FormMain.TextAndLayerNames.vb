@@ -41,7 +41,7 @@ Partial Public Class FormMain
         ReDim otherFonts(-1)
 
         'Skall textobjekt kontrolleras
-        If iniFile.GetString("AutoCad.Text", "AutoCad.Text.Font.F" & CStr(iList), "False") = "True" Then
+        If iniFile.GetString("AutoCad.Text", "AutoCad.Text.Font.F" & iList, "False") = "True" Then
 
             'Lista uppteckningen som skall användas i rapporten
             FontList = FontList & "<tr><td class=""nmiddle""><b>Fonter (godkända)</b></td>"
@@ -86,7 +86,7 @@ Partial Public Class FormMain
                                         ' F<iList> section. The first missing or empty key ends
                                         ' the list, so a gap hides every later entry. Matching
                                         ' ignores case.
-                                        sTmp = iniFile.GetString("AutoCad.Text.Font.F" & CStr(iList), CStr(i), "")
+                                        sTmp = iniFile.GetString("AutoCad.Text.Font.F" & iList, i, "")
                                         While sTmp <> ""
                                             If UCase(sTmp) = UCase(sFont) Then
                                                 found = True
@@ -97,7 +97,7 @@ Partial Public Class FormMain
                                                 Exit For
                                             End If
                                             i = i + 1
-                                            sTmp = iniFile.GetString("AutoCad.Text.Font.F" & CStr(iList), CStr(i), "")
+                                            sTmp = iniFile.GetString("AutoCad.Text.Font.F" & iList, i, "")
                                         End While
                                     End If
                                 Next
@@ -122,7 +122,7 @@ Partial Public Class FormMain
 
                                         'Hämta fonten och inför rätt fontnamn
                                         i = 1
-                                        sTmp = iniFile.GetString("AutoCad.Text.Font.F" & CStr(iList), CStr(i), "")
+                                        sTmp = iniFile.GetString("AutoCad.Text.Font.F" & iList, i, "")
                                         While sTmp <> ""
                                             If UCase(sTmp) = UCase(sFont) Then
                                                 found = True
@@ -130,7 +130,7 @@ Partial Public Class FormMain
                                                 Exit For
                                             End If
                                             i = i + 1
-                                            sTmp = iniFile.GetString("AutoCad.Text.Font.F" & CStr(iList), CStr(i), "")
+                                            sTmp = iniFile.GetString("AutoCad.Text.Font.F" & iList, i, "")
                                         End While
                                     End If
                                 Next
@@ -195,14 +195,14 @@ Partial Public Class FormMain
 
                                         'Hämta fonten och inför rätt fontnamn
                                         i = 1
-                                        sTmp = iniFile.GetString("AutoCad.Text.Font.F" & CStr(iList), CStr(i), "")
+                                        sTmp = iniFile.GetString("AutoCad.Text.Font.F" & iList, i, "")
                                         While sTmp <> ""
                                             If UCase(sTmp) = UCase(sFont) Then
                                                 found = True
                                                 Exit For
                                             End If
                                             i = i + 1
-                                            sTmp = iniFile.GetString("AutoCad.Text.Font.F" & CStr(iList), CStr(i), "")
+                                            sTmp = iniFile.GetString("AutoCad.Text.Font.F" & iList, i, "")
                                         End While
                                     End If
                                 Next
@@ -227,14 +227,14 @@ Partial Public Class FormMain
 
                                         'Hämta fonten och inför rätt fontnamn
                                         i = 1
-                                        sTmp = iniFile.GetString("AutoCad.Text.Font.F" & CStr(iList), CStr(i), "")
+                                        sTmp = iniFile.GetString("AutoCad.Text.Font.F" & iList, i, "")
                                         While sTmp <> ""
                                             If UCase(sTmp) = UCase(sFont) Then
                                                 found = True
                                                 Exit For
                                             End If
                                             i = i + 1
-                                            sTmp = iniFile.GetString("AutoCad.Text.Font.F" & CStr(iList), CStr(i), "")
+                                            sTmp = iniFile.GetString("AutoCad.Text.Font.F" & iList, i, "")
                                         End While
                                     End If
                                 Next
@@ -299,13 +299,13 @@ Partial Public Class FormMain
         FontList = ""
         ReDim otherFonts(-1)
         ' Only the exact string "True" enables a check. Any other case or value leaves it off.
-        If iniFile.GetString("AutoCad.Text", "AutoCad.Text.Size.F" & CStr(iList), "False") = "True" Then
+        If iniFile.GetString("AutoCad.Text", "AutoCad.Text.Size.F" & iList, "False") = "True" Then
 
             'Lista uppteckningen som skall användas i rapporten
             FontList = FontList & "<tr><td class=""nmiddle""><b>Fontstorlekar (godkända)</b></td>"
             Try
 
-                sTolerance = iniFile.GetString("AutoCad.Text.Size.F" & CStr(iList), "Tolerance", "0")
+                sTolerance = iniFile.GetString("AutoCad.Text.Size.F" & iList, "Tolerance", "0")
                 ' txtSize holds the tolerance, not a text size. CDbl parses with the current
                 ' culture. A value it cannot parse throws into the Catch before any entity is
                 ' read, so the row reports that the check could not be carried through.
@@ -334,7 +334,7 @@ Partial Public Class FormMain
                                 ' example, height 250 with LTSCALE 100 gives 2.5.
                                 txtSizeObj = System.Math.Round(AcadTextObj.Height / LT, 1)
                                 i = 1
-                                sTmp = iniFile.GetString("AutoCad.Text.Size.F" & CStr(iList), CStr(i), "")
+                                sTmp = iniFile.GetString("AutoCad.Text.Size.F" & iList, i, "")
                                 While sTmp <> ""
                                     ' The test is inclusive. Size 2.5 against listed "2.0" with
                                     ' tolerance 0.5 gives a difference of 0.5, which passes. With
@@ -345,7 +345,7 @@ Partial Public Class FormMain
                                         found = True
                                     End If
                                     i = i + 1
-                                    sTmp = iniFile.GetString("AutoCad.Text.Size.F" & CStr(iList), CStr(i), "")
+                                    sTmp = iniFile.GetString("AutoCad.Text.Size.F" & iList, i, "")
                                 End While
                                 'Mtext
                             ElseIf TextElement.ObjectName = "AcDbMText" Then
@@ -353,13 +353,13 @@ Partial Public Class FormMain
                                 McadTextObj = TextElement
                                 txtSizeObj = System.Math.Round(McadTextObj.Height / LT, 1)
                                 i = 1
-                                sTmp = iniFile.GetString("AutoCad.Text.Size.F" & CStr(iList), CStr(i), "")
+                                sTmp = iniFile.GetString("AutoCad.Text.Size.F" & iList, i, "")
                                 While sTmp <> ""
                                     If System.Math.Abs(txtSizeObj - CDbl(sTmp)) <= txtSize Then
                                         found = True
                                     End If
                                     i = i + 1
-                                    sTmp = iniFile.GetString("AutoCad.Text.Size.F" & CStr(iList), CStr(i), "")
+                                    sTmp = iniFile.GetString("AutoCad.Text.Size.F" & iList, i, "")
                                 End While
                             End If
 
@@ -379,11 +379,11 @@ Partial Public Class FormMain
                                 End If
 
                                 If errors = 0 Then
-                                    FontList = FontList & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Hittade följande ej godkända fontstorlekar: " & CStr(txtSizeObj)
+                                    FontList = FontList & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Hittade följande ej godkända fontstorlekar: " & txtSizeObj
                                     errors = errors + 1
                                 Else
                                     If exists = False Then
-                                        FontList = FontList & ", " & CStr(txtSizeObj)
+                                        FontList = FontList & ", " & txtSizeObj
                                     End If
                                 End If
                             End If
@@ -409,13 +409,13 @@ Partial Public Class FormMain
                                 ' when the check ends.
                                 txtSizeObj = System.Math.Round(AcadTextObj.Height, 1)
                                 i = 1
-                                sTmp = iniFile.GetString("AutoCad.Text.Size.F" & CStr(iList), CStr(i), "")
+                                sTmp = iniFile.GetString("AutoCad.Text.Size.F" & iList, i, "")
                                 While sTmp <> ""
                                     If System.Math.Abs(txtSizeObj - CDbl(sTmp)) <= txtSize Then
                                         found = True
                                     End If
                                     i = i + 1
-                                    sTmp = iniFile.GetString("AutoCad.Text.Size.F" & CStr(iList), CStr(i), "")
+                                    sTmp = iniFile.GetString("AutoCad.Text.Size.F" & iList, i, "")
                                 End While
                                 'Mtext
                             ElseIf TextElement.ObjectName = "AcDbMText" Then
@@ -423,13 +423,13 @@ Partial Public Class FormMain
                                 McadTextObj = TextElement
                                 txtSizeObj = System.Math.Round(McadTextObj.Height, 1)
                                 i = 1
-                                sTmp = iniFile.GetString("AutoCad.Text.Size.F" & CStr(iList), CStr(i), "")
+                                sTmp = iniFile.GetString("AutoCad.Text.Size.F" & iList, i, "")
                                 While sTmp <> ""
                                     If System.Math.Abs(txtSizeObj - CDbl(sTmp)) <= txtSize Then
                                         found = True
                                     End If
                                     i = i + 1
-                                    sTmp = iniFile.GetString("AutoCad.Text.Size.F" & CStr(iList), CStr(i), "")
+                                    sTmp = iniFile.GetString("AutoCad.Text.Size.F" & iList, i, "")
                                 End While
                             End If
 
@@ -447,11 +447,11 @@ Partial Public Class FormMain
                                 End If
 
                                 If errors = 0 Then
-                                    FontList = FontList & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Hittade följande ej godkända fontstorlekar: " & CStr(txtSizeObj)
+                                    FontList = FontList & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Hittade följande ej godkända fontstorlekar: " & txtSizeObj
                                     errors = errors + 1
                                 Else
                                     If exists = False Then
-                                        FontList = FontList & ", " & CStr(txtSizeObj)
+                                        FontList = FontList & ", " & txtSizeObj
                                     End If
                                 End If
                             End If

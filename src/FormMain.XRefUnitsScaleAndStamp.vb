@@ -400,7 +400,7 @@ lblAfter:
                 ' Accepted scales are read from keys "1", "2", "3" and onward until the first key
                 ' that is missing or empty, so a gap in the numbering ends the list.
                 Dim i As Integer = 1
-                Dim tmpstr As String = iniFile.GetString("AutoCad.Scale.F" & iList, CStr(i), "")
+                Dim tmpstr As String = iniFile.GetString("AutoCad.Scale.F" & iList, i, "")
                 Do While Not tmpstr = ""
                     Dim divident As Integer = InStr(tmpstr, ":", CompareMethod.Text)
                     Dim ScaleOK As Double
@@ -419,7 +419,7 @@ lblAfter:
                         Exit Do
                     End If
                     i = i + 1
-                    tmpstr = iniFile.GetString("AutoCad.Scale.F" & iList, CStr(i), "")
+                    tmpstr = iniFile.GetString("AutoCad.Scale.F" & iList, i, "")
                 Loop
 
                 If isOK = False Then
@@ -494,7 +494,7 @@ lblAfter:
                         ' the new slot is the last one. It stores the entry number as text so that
                         ' the ".Model" and ".Layout" keys can be built from it.
                         ReDim Preserve tmpBlockArray(tmpBlockArray.Length)
-                        tmpBlockArray(tmpBlockArray.Length - 1) = CStr(index)
+                        tmpBlockArray(tmpBlockArray.Length - 1) = index
                     End If
                     index = index + 1
                     tmpstr = iniFile.GetString("AutoCad.Stamp.F" & iList, index, "")

@@ -31,30 +31,23 @@ Public Class OdaHostAppClass
     End Sub
 End Class
 
-Public Interface IAcadApplication
-    ReadOnly Property Documents As AcadDocuments
-    ReadOnly Property ActiveDocument As AcadDocument
-    Sub Quit()
-End Interface
-
 Public Class AcadApplication
-    Implements IAcadApplication
 
     Private ReadOnly docs As New AcadDocuments
 
-    Public ReadOnly Property Documents As AcadDocuments Implements IAcadApplication.Documents
+    Public ReadOnly Property Documents As AcadDocuments
         Get
             Return docs
         End Get
     End Property
 
-    Public ReadOnly Property ActiveDocument As AcadDocument Implements IAcadApplication.ActiveDocument
+    Public ReadOnly Property ActiveDocument As AcadDocument
         Get
             Return docs.Active
         End Get
     End Property
 
-    Public Sub Quit() Implements IAcadApplication.Quit
+    Public Sub Quit()
         docs.Active = Nothing
     End Sub
 End Class
