@@ -1,6 +1,4 @@
-Imports System.ComponentModel
 Imports System.Net
-Imports System.Text
 Imports System.Text.RegularExpressions
 
 Partial Public Class FormMain

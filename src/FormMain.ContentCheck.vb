@@ -1,20 +1,9 @@
 Imports System.Threading
-Imports System.Runtime.InteropServices
 
 Partial Public Class FormMain
     Inherits System.Windows.Forms.Form
 
-    'ODA-kontroll
 #Region "ODA-kontroll"
-    'ODA-kontroll
-
-#Region "Declarations"
-    ' Base application
-    ' Base AutoCAD application interface
-
-    'Arrayer med listor på filer och kontrollresultat
-
-#End Region
 
     ' Kontroll av innehåll
     Private Sub CheckAutoCad()
@@ -546,11 +535,11 @@ Next3:
     Private Sub CheckVersions(ByVal ReportList() As String, _
     ByVal FileListErrors() As Integer, ByVal iList As Integer, ByVal iPos As Integer)
 
-        Dim [cType] As String
+        Dim description As String
         Dim good As Boolean
         Dim i As Integer
 
-        Dim eLoop As Integer = 0
+        Dim noOfErrors As Integer = 0
         Dim eString As String = ""
         'min version
         Dim cMinVersion As String
@@ -572,11 +561,11 @@ Next3:
                     ' conversion is reported as a failed check and counts one error.
                     If CInt(cMinVersion) > CInt(cVersion) Then
                         ' An optional Description text is put in brackets in the failure message.
-                        [cType] = iniFile.GetString("AutoCad.Versions.Minversion.F" & iList, "Description", "")
-                        If [cType] <> "" Then
+                        description = iniFile.GetString("AutoCad.Versions.Minversion.F" & iList, "Description", "")
+                        If description <> "" Then
                             eString = eString & "<td class=""wmiddle""><font color=red>" & _
                                 "<img src=cancel.gif>Filen är sparad i en för gammal version (" & _
-                                [cType] & ").</font></td></tr>"
+                                description & ").</font></td></tr>"
 
                         Else
                             eString = eString & "<td class=""wmiddle""><font color=red>" & _
@@ -584,7 +573,7 @@ Next3:
 
                         End If
 
-                        eLoop = eLoop + 1
+                        noOfErrors = noOfErrors + 1
 
                     Else
 
@@ -595,7 +584,7 @@ Next3:
                 Catch ex As Exception
                     eString = "<tr><td class=""nmiddle""><b>Minimiversion, AutoCad</b></td><td class=""wmiddle""><font color=red>" & _
                         "<img src=cancel.gif>Kontrollen kunde inte genomföras.</font></td></tr>"
-                    eLoop = eLoop + 1
+                    noOfErrors = noOfErrors + 1
                 End Try
             End If
         End If
@@ -603,16 +592,16 @@ Next3:
         ' nothing is counted.
         If eString <> "" Then
             ' Failures are always written, and passes only when ShowAll is set.
-            If eLoop <> 0 Or ShowAll Then
+            If noOfErrors <> 0 Or ShowAll Then
                 ReportList(iPos) = ReportList(iPos) & eString
             End If
-            FileListErrors(iPos) = FileListErrors(iPos) + eLoop
+            FileListErrors(iPos) = FileListErrors(iPos) + noOfErrors
         End If
-        ' Adding when eLoop is 0 changes nothing, so this can stay outside the If.
-        noOfglobalErrors = noOfglobalErrors + eLoop
+        ' Adding when noOfErrors is 0 changes nothing, so this can stay outside the If.
+        noOfglobalErrors = noOfglobalErrors + noOfErrors
 
         'kontroll allowedVersion
-        eLoop = 0
+        noOfErrors = 0
         ' Reset so the allowed-versions check gets its own row and its own count, separate from
         ' the minimum-version result.
         eString = ""
@@ -643,18 +632,18 @@ Next3:
                 If Not good Then
                     ' The Description key sits in the same section as the numbered keys, but the
                     ' scan never reaches it because it only reads numeric keys.
-                    [cType] = iniFile.GetString("AutoCad.Versions.AllowedVersions.F" & iList, "Description", "")
-                    If [cType] <> "" Then
+                    description = iniFile.GetString("AutoCad.Versions.AllowedVersions.F" & iList, "Description", "")
+                    If description <> "" Then
                         eString = eString & "<td class=""wmiddle""><font color=red>" & _
                             "<img src=cancel.gif>Filen är sparad i en ej tillåten version (" & _
-                            [cType] & ").</font></td></tr>"
+                            description & ").</font></td></tr>"
                     Else
                         eString = eString & "<td class=""wmiddle""><font color=red>" & _
                             "<img src=cancel.gif>Filen är sparad i en ej tillåten version.</font></td></tr>"
 
                     End If
 
-                    eLoop = eLoop + 1
+                    noOfErrors = noOfErrors + 1
                 Else
 
                     eString = eString & "<td class=""wmiddle""><font color=green>" & _
@@ -665,19 +654,19 @@ Next3:
             Catch ex As Exception
                 eString = "<tr><td class=""nmiddle""><b>Tillåtna versioner, AutoCad</b></td><td class=""wmiddle""><font color=red>" & _
                     "<img src=cancel.gif>Kontrollen kunde inte genomföras.</font></td></tr>"
-                eLoop = eLoop + 1
+                noOfErrors = noOfErrors + 1
             End Try
 
         End If
         ' Same reporting rule as the minimum-version check: failures always, passes only with
         ' ShowAll.
         If eString <> "" Then
-            If eLoop <> 0 Or ShowAll Then
+            If noOfErrors <> 0 Or ShowAll Then
                 ReportList(iPos) = ReportList(iPos) & eString
             End If
-            FileListErrors(iPos) = FileListErrors(iPos) + eLoop
+            FileListErrors(iPos) = FileListErrors(iPos) + noOfErrors
         End If
-        noOfglobalErrors = noOfglobalErrors + eLoop
+        noOfglobalErrors = noOfglobalErrors + noOfErrors
     End Sub
     ''' <summary>
     ''' Only called when AutoCad.Layers is "True", which is also the only case in which the layer

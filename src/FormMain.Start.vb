@@ -1,8 +1,5 @@
 Option Strict On
 
-Imports System.Text
-Imports TeighaX
-
 Partial Public Class FormMain
     Inherits System.Windows.Forms.Form
 
