@@ -20,14 +20,13 @@ Partial Public Class FormMain
         Dim FontList As String
         Dim TextLayoutObj As TeighaX.IAcadLayout
         Dim AcadTextObj As TeighaX.IAcadText
-        Dim McadTextObj As TeighaX.IAcadMText
+        Dim AcadMTextObj As TeighaX.IAcadMText
         Dim AcadStyleObj As TeighaX.IAcadTextStyle
         Dim errors As Integer
-        Dim ilist2 As Integer
+        Dim shxPos As Integer
         Dim i As Integer
         Dim sTmp As String
-        Dim sTolerance As String
-        Dim txtSize As Double
+        Dim tolerance As Double
         Dim txtSizeObj As Double
         Dim LT As Object
         Dim otherFonts() As String
@@ -72,9 +71,9 @@ Partial Public Class FormMain
                                         ' Anything before the extension, including a folder, is
                                         ' kept.
                                         If sFont = "" Then
-                                            ilist2 = InStr(UCase(AcadStyleObj.fontFile), ".SHX", CompareMethod.Text)
-                                            If ilist2 > 0 Then
-                                                sFont = AcadStyleObj.fontFile.Substring(0, ilist2 - 1)
+                                            shxPos = InStr(UCase(AcadStyleObj.fontFile), ".SHX", CompareMethod.Text)
+                                            If shxPos > 0 Then
+                                                sFont = AcadStyleObj.fontFile.Substring(0, shxPos - 1)
                                             Else
                                                 sFont = AcadStyleObj.fontFile
                                             End If
@@ -104,17 +103,17 @@ Partial Public Class FormMain
                                 'Mtext
                             ElseIf TextElement.ObjectName = "AcDbMText" Then
                                 ok = True
-                                McadTextObj = TextElement
+                                AcadMTextObj = TextElement
                                 found = False
 
                                 'Hämta fontnamnet från objekten av typen Text
                                 For Each AcadStyleObj In odaApp.ActiveDocument.TextStyles
-                                    If UCase(McadTextObj.StyleName) = UCase(AcadStyleObj.Name) Then
+                                    If UCase(AcadMTextObj.StyleName) = UCase(AcadStyleObj.Name) Then
                                         AcadStyleObj.GetFont(sFont, RtnBigFont, RtnFont, TextTypeWidth, TextTypeHeight)
                                         If sFont = "" Then
-                                            ilist2 = InStr(UCase(AcadStyleObj.fontFile), ".SHX", CompareMethod.Text)
-                                            If ilist2 > 0 Then
-                                                sFont = AcadStyleObj.fontFile.Substring(0, ilist2 - 1)
+                                            shxPos = InStr(UCase(AcadStyleObj.fontFile), ".SHX", CompareMethod.Text)
+                                            If shxPos > 0 Then
+                                                sFont = AcadStyleObj.fontFile.Substring(0, shxPos - 1)
                                             Else
                                                 sFont = AcadStyleObj.fontFile
                                             End If
@@ -185,9 +184,9 @@ Partial Public Class FormMain
                                     If UCase(AcadTextObj.StyleName) = UCase(AcadStyleObj.Name) Then
                                         AcadStyleObj.GetFont(sFont, RtnBigFont, RtnFont, TextTypeWidth, TextTypeHeight)
                                         If sFont = "" Then
-                                            ilist2 = InStr(UCase(AcadStyleObj.fontFile), ".SHX", CompareMethod.Text)
-                                            If ilist2 > 0 Then
-                                                sFont = AcadStyleObj.fontFile.Substring(0, ilist2 - 1)
+                                            shxPos = InStr(UCase(AcadStyleObj.fontFile), ".SHX", CompareMethod.Text)
+                                            If shxPos > 0 Then
+                                                sFont = AcadStyleObj.fontFile.Substring(0, shxPos - 1)
                                             Else
                                                 sFont = AcadStyleObj.fontFile
                                             End If
@@ -209,17 +208,17 @@ Partial Public Class FormMain
                                 'Mtext
                             ElseIf TextElement.ObjectName = "AcDbMText" Then
                                 ok = True
-                                McadTextObj = TextElement
+                                AcadMTextObj = TextElement
                                 found = False
 
                                 'Hämta fontnamnet från objekten av typen Text
                                 For Each AcadStyleObj In odaApp.ActiveDocument.TextStyles
-                                    If UCase(McadTextObj.StyleName) = UCase(AcadStyleObj.Name) Then
+                                    If UCase(AcadMTextObj.StyleName) = UCase(AcadStyleObj.Name) Then
                                         AcadStyleObj.GetFont(sFont, RtnBigFont, RtnFont, TextTypeWidth, TextTypeHeight)
                                         If sFont = "" Then
-                                            ilist2 = InStr(UCase(AcadStyleObj.fontFile), ".SHX", CompareMethod.Text)
-                                            If ilist2 > 0 Then
-                                                sFont = AcadStyleObj.fontFile.Substring(0, ilist2 - 1)
+                                            shxPos = InStr(UCase(AcadStyleObj.fontFile), ".SHX", CompareMethod.Text)
+                                            If shxPos > 0 Then
+                                                sFont = AcadStyleObj.fontFile.Substring(0, shxPos - 1)
                                             Else
                                                 sFont = AcadStyleObj.fontFile
                                             End If
@@ -305,11 +304,10 @@ Partial Public Class FormMain
             FontList = FontList & "<tr><td class=""nmiddle""><b>Fontstorlekar (godkända)</b></td>"
             Try
 
-                sTolerance = iniFile.GetString("AutoCad.Text.Size.F" & iList, "Tolerance", "0")
-                ' txtSize holds the tolerance, not a text size. CDbl parses with the current
-                ' culture. A value it cannot parse throws into the Catch before any entity is
-                ' read, so the row reports that the check could not be carried through.
-                txtSize = CDbl(sTolerance)
+                ' CDbl parses with the current culture. A value it cannot parse throws into the
+                ' Catch before any entity is read, so the row reports that the check could not be
+                ' carried through.
+                tolerance = CDbl(iniFile.GetString("AutoCad.Text.Size.F" & iList, "Tolerance", "0"))
 
                 'Hämta fontstorlekarna för de olika objekten av typen Text
                 For Each TextLayoutObj In odaApp.ActiveDocument.Layouts
@@ -341,7 +339,7 @@ Partial Public Class FormMain
                                     ' the default tolerance of 0 only exact matches pass. A
                                     ' non-numeric list entry throws and ends the whole check,
                                     ' which the row then reports.
-                                    If System.Math.Abs(txtSizeObj - CDbl(sTmp)) <= txtSize Then
+                                    If System.Math.Abs(txtSizeObj - CDbl(sTmp)) <= tolerance Then
                                         found = True
                                     End If
                                     i = i + 1
@@ -350,12 +348,12 @@ Partial Public Class FormMain
                                 'Mtext
                             ElseIf TextElement.ObjectName = "AcDbMText" Then
                                 ok = True
-                                McadTextObj = TextElement
-                                txtSizeObj = System.Math.Round(McadTextObj.Height / LT, 1)
+                                AcadMTextObj = TextElement
+                                txtSizeObj = System.Math.Round(AcadMTextObj.Height / LT, 1)
                                 i = 1
                                 sTmp = iniFile.GetString("AutoCad.Text.Size.F" & iList, i, "")
                                 While sTmp <> ""
-                                    If System.Math.Abs(txtSizeObj - CDbl(sTmp)) <= txtSize Then
+                                    If System.Math.Abs(txtSizeObj - CDbl(sTmp)) <= tolerance Then
                                         found = True
                                     End If
                                     i = i + 1
@@ -411,7 +409,7 @@ Partial Public Class FormMain
                                 i = 1
                                 sTmp = iniFile.GetString("AutoCad.Text.Size.F" & iList, i, "")
                                 While sTmp <> ""
-                                    If System.Math.Abs(txtSizeObj - CDbl(sTmp)) <= txtSize Then
+                                    If System.Math.Abs(txtSizeObj - CDbl(sTmp)) <= tolerance Then
                                         found = True
                                     End If
                                     i = i + 1
@@ -420,12 +418,12 @@ Partial Public Class FormMain
                                 'Mtext
                             ElseIf TextElement.ObjectName = "AcDbMText" Then
                                 ok = True
-                                McadTextObj = TextElement
-                                txtSizeObj = System.Math.Round(McadTextObj.Height, 1)
+                                AcadMTextObj = TextElement
+                                txtSizeObj = System.Math.Round(AcadMTextObj.Height, 1)
                                 i = 1
                                 sTmp = iniFile.GetString("AutoCad.Text.Size.F" & iList, i, "")
                                 While sTmp <> ""
-                                    If System.Math.Abs(txtSizeObj - CDbl(sTmp)) <= txtSize Then
+                                    If System.Math.Abs(txtSizeObj - CDbl(sTmp)) <= tolerance Then
                                         found = True
                                     End If
                                     i = i + 1
