@@ -1,8 +1,6 @@
 Partial Public Class FormMain
     Inherits System.Windows.Forms.Form
 
-    'Global variables
-
 #Region "Checking routines"
 
     ''' <summary>
@@ -241,11 +239,11 @@ Partial Public Class FormMain
                 'We have to check - ignore here if nothing is declared in the ini-file!
                 Try
                     'First, get what mode the file is saved in
-                    Dim tempCurrentTileMode As Object
+                    Dim currentTileMode As Object
                     ' TILEMODE is 1 when the drawing was saved with model space active and 0 with
                     ' a layout active. Any exception from here on, including a non-integer
                     ' Tilemode in the ini, is caught and counts one error.
-                    tempCurrentTileMode = odaApp.ActiveDocument.GetVariable("TILEMODE")
+                    currentTileMode = odaApp.ActiveDocument.GetVariable("TILEMODE")
                     'Then set label for what the ini-file states
                     If CType(ThisTileMode, Integer) = 0 Then
                         sReportTemp = "<tr><td class=""nmiddle""><b>Sparad i Layout</b></td>"
@@ -253,7 +251,7 @@ Partial Public Class FormMain
                         sReportTemp = "<tr><td class=""nmiddle""><b>Sparad i Model</b></td>"
                     End If
                     'Then compare Mode
-                    If (CType(ThisTileMode, Integer) <> CType(tempCurrentTileMode, Integer)) Then
+                    If (CType(ThisTileMode, Integer) <> CType(currentTileMode, Integer)) Then
                         sReportTemp = sReportTemp & "<td class=""wmiddle""><img src=cancel.gif><font color=red>Nej</font></td></tr>"
                         noOfErrors = noOfErrors + 1
                     Else
@@ -284,9 +282,9 @@ Partial Public Class FormMain
         Dim pX As Double = 0
         Dim pY As Double = 0
         Dim iPaper As Integer
-        Dim squarePpX, squarePpY As Integer
+        Dim formatX, formatY As Integer
         Dim sLayoutsToBeChecked, sModelToBeChecked As String
-        Dim CharToFind As Integer
+        Dim commaPos As Integer
         Dim noOfErrors As Integer = 0
         Dim oLayout As TeighaX.IAcadLayout
         Dim sReportTemp As String = ""
@@ -311,16 +309,16 @@ Partial Public Class FormMain
                         correctFormat = False
                         Do While (sFormatToBeChecked <> "")
                             'Do for all the allowed formats
-                            CharToFind = InStr(sFormatToBeChecked, ",", CompareMethod.Text)
-                            If CharToFind > 0 Then
+                            commaPos = InStr(sFormatToBeChecked, ",", CompareMethod.Text)
+                            If commaPos > 0 Then
                                 ' InStr is 1-based while Substring is 0-based. For "420,297"
-                                ' CharToFind is 4, which gives "420" and "297". X is compared with
+                                ' commaPos is 4, which gives "420" and "297". X is compared with
                                 ' the width and Y with the height, so orientation counts and a
                                 ' rotated sheet needs its own entry. With tolerance 2, a 421.3 x
                                 ' 296.0 sheet passes.
-                                squarePpX = CType(sFormatToBeChecked.Substring(0, CharToFind - 1), Integer)
-                                squarePpY = CType(sFormatToBeChecked.Substring(CharToFind), Integer)
-                                If Math.Abs(squarePpX - pX) <= tolerance And Math.Abs(squarePpY - pY) <= tolerance Then
+                                formatX = CType(sFormatToBeChecked.Substring(0, commaPos - 1), Integer)
+                                formatY = CType(sFormatToBeChecked.Substring(commaPos), Integer)
+                                If Math.Abs(formatX - pX) <= tolerance And Math.Abs(formatY - pY) <= tolerance Then
                                     correctFormat = True
                                 End If
                             End If
@@ -332,7 +330,7 @@ Partial Public Class FormMain
                                 sReportTemp = sReportTemp & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Följande layouter är i fel format: " & oLayout.Name
                                 noOfErrors = noOfErrors + 1
                             Else
-                                sReportTemp = sReportTemp & ", " & (oLayout.Name)
+                                sReportTemp = sReportTemp & ", " & oLayout.Name
                             End If
                         End If
                     End If
@@ -365,15 +363,15 @@ Partial Public Class FormMain
         Dim sLookFor As String
         Dim TypeOfBlockFound As Boolean
         Dim sTypeOfBlock As String
-        Dim BlockList As Integer
+        Dim iBlock As Integer
         Dim noOfErrors As Integer = 0
         Dim blknext As TeighaX.IAcadBlock
         Dim sReportTemp As String = ""
 
         If iniFile.GetString("AutoCad.Blocktype", "AutoCad.Blocktype.F" & iList, "False") = "True" Then
             TypeOfBlockFound = False
-            BlockList = 1
-            sLookFor = iniFile.GetString("AutoCad.Blocktype.F" & iList, BlockList, "")
+            iBlock = 1
+            sLookFor = iniFile.GetString("AutoCad.Blocktype.F" & iList, iBlock, "")
             Do While sLookFor <> ""
                 'Do for all the mandatory blocks
                 For Each blknext In odaApp.ActiveDocument.Blocks
@@ -381,7 +379,7 @@ Partial Public Class FormMain
                         TypeOfBlockFound = True
                         ' Type is read from key "<n>.Type". An empty value, or any value other
                         ' than XREF or INSERT in any case, skips the block.
-                        sTypeOfBlock = iniFile.GetString("AutoCad.Blocktype.F" & iList, BlockList & ".Type", "")
+                        sTypeOfBlock = iniFile.GetString("AutoCad.Blocktype.F" & iList, iBlock & ".Type", "")
                         If (sTypeOfBlock <> "") Then
                             If UCase(sTypeOfBlock) = "XREF" Then
                                 ' Lines for successive blocks are separated by <br>, and the whole
@@ -419,8 +417,8 @@ Partial Public Class FormMain
                         End If
                     End If
                 Next
-                BlockList = BlockList + 1
-                sLookFor = iniFile.GetString("AutoCad.Blocktype.F" & iList, BlockList, "")
+                iBlock = iBlock + 1
+                sLookFor = iniFile.GetString("AutoCad.Blocktype.F" & iList, iBlock, "")
             Loop
             ' This is True only when none of the listed blocks exist, including when the list is
             ' empty. A single missing block among found ones is not reported.
@@ -446,13 +444,12 @@ Partial Public Class FormMain
         Dim FoundValue As Boolean
         Dim ThisBlockLookedFor As Boolean
         Dim sLookFor As String
-        Dim AttributeList As Integer
-        Dim ValueList As Integer
-        Dim BloCurrentAttributeCount As Integer
+        Dim iBlock As Integer
+        Dim iValue As Integer
+        Dim iItem As Integer
         Dim noOfErrors As Integer = 0
         Dim blknext As TeighaX.IAcadBlock
         Dim sReportTemp As String = ""
-        Dim TagStringInIni As String
 
         If iniFile.GetString("AutoCad.Attributes", "AutoCad.Attributes.F" & iList, "False") = "True" Then
             ThisBlockLookedFor = False
@@ -461,8 +458,8 @@ Partial Public Class FormMain
             ' looked up in the definition, not in inserted references.
             For Each blknext In odaApp.ActiveDocument.Blocks
                 'First, go through list of blocks from ini and find this block
-                AttributeList = 1
-                sLookFor = iniFile.GetString("AutoCad.Attributes.F" & iList, AttributeList, "")
+                iBlock = 1
+                sLookFor = iniFile.GetString("AutoCad.Attributes.F" & iList, iBlock, "")
                 ' Block names are keys "1", "2", ... and the tags for block n are "n.Value.1",
                 ' "n.Value.2", ... Each list ends at the first empty key.
                 Do While sLookFor <> ""
@@ -472,21 +469,20 @@ Partial Public Class FormMain
                         If sReportTemp <> "" Then
                             sReportTemp = sReportTemp & "<br>"
                         End If
-                        ValueList = 1
-                        sValueInIni = iniFile.GetString("AutoCad.Attributes.F" & iList, AttributeList & ".Value." & ValueList, "")
+                        iValue = 1
+                        sValueInIni = iniFile.GetString("AutoCad.Attributes.F" & iList, iBlock & ".Value." & iValue, "")
                         ' Starts True so that a listed block with no tags configured is reported
                         ' as ok.
                         FoundValue = True
                         Do While sValueInIni <> ""
                             'Go through list of Attributes and Values from ini and look for them once
                             FoundValue = False
-                            For BloCurrentAttributeCount = 0 To blknext.Count - 1
+                            For iItem = 0 To blknext.Count - 1
                                 'Check each attribute if same as in ini
-                                If (blknext.Item(BloCurrentAttributeCount).ObjectName = "AcDbAttributeDefinition") Then
-                                    ' Casting to Object makes TagString and PromptString
-                                    ' late-bound, which needs Option Strict Off.
-                                    If (UCase(CType(blknext.Item(BloCurrentAttributeCount), Object).TagString) = UCase(sValueInIni)) Then
-                                        TagStringInIni = CType(blknext.Item(BloCurrentAttributeCount), Object).PromptString
+                                If (blknext.Item(iItem).ObjectName = "AcDbAttributeDefinition") Then
+                                    ' Casting to Object makes TagString late-bound, which needs
+                                    ' Option Strict Off.
+                                    If (UCase(CType(blknext.Item(iItem), Object).TagString) = UCase(sValueInIni)) Then
                                         FoundValue = True
                                     End If
                                 End If
@@ -502,8 +498,8 @@ Partial Public Class FormMain
                                 ' red line.
                                 Exit Do
                             Else
-                                ValueList = ValueList + 1
-                                sValueInIni = iniFile.GetString("AutoCad.Attributes.F" & iList, AttributeList & ".Value." & ValueList, "")
+                                iValue = iValue + 1
+                                sValueInIni = iniFile.GetString("AutoCad.Attributes.F" & iList, iBlock & ".Value." & iValue, "")
                             End If
                         Loop
                         If FoundValue = True Then
@@ -513,8 +509,8 @@ Partial Public Class FormMain
                             End If
                         End If
                     End If
-                    AttributeList = AttributeList + 1
-                    sLookFor = iniFile.GetString("AutoCad.Attributes.F" & iList, AttributeList, "")
+                    iBlock = iBlock + 1
+                    sLookFor = iniFile.GetString("AutoCad.Attributes.F" & iList, iBlock, "")
                 Loop
             Next
             If (ThisBlockLookedFor = False) Then

@@ -426,13 +426,6 @@ Public Class AcadEntity
         End Get
     End Property
 
-    ''' <summary>The prompt of an attribute definition, which the program reads late-bound.</summary>
-    Public ReadOnly Property PromptString As String
-        Get
-            Return AcadDocument.Field(values, 3)
-        End Get
-    End Property
-
     Public Function GetAttributes() As Object Implements IAcadBlockReference.GetAttributes
         Return Attributes.ToArray()
     End Function
