@@ -4,10 +4,6 @@ Imports System.Text.RegularExpressions
 Partial Public Class FormMain
     Inherits System.Windows.Forms.Form
 
-    'Start-FormMain.vb
-    'General declaration for the form
-
-
 #Region "Layoutproperties"
 
     ''' <summary>
@@ -18,11 +14,11 @@ Partial Public Class FormMain
     ''' "True".
     ''' </summary>
     Private Sub CheckAttributeValues(ByVal ReportList() As String, ByVal FileListErrors() As Integer, ByVal iList As Integer, ByVal iPos As Integer)
-        Dim BlockNames() As String = New String() {}
+        Dim BlockKeys() As String = New String() {}
         Dim tmpAttrValue As String
         Dim iBlock, iAttr As Integer
         Dim iLayoutErrors As Integer = 0
-        Dim xLayoutError As TeighaX.IAcadLayout
+        Dim oLayout As TeighaX.IAcadLayout
         Dim cBlock As TeighaX.IAcadBlock
         Dim xAtt As TeighaX.IAcadAttributeReference
         Dim AttributesCol As Object
@@ -32,7 +28,7 @@ Partial Public Class FormMain
         Dim tmpAttrField As String
         Dim tmpAttrValueErr As String
         Dim re As Regex
-        Dim UpdateError As Boolean
+        Dim blockFound As Boolean
         Dim tmpBlockRef As TeighaX.IAcadBlockReference
         Dim tmpObj As Object
 
@@ -47,11 +43,11 @@ Partial Public Class FormMain
                 tmpAttrValue = iniFile.GetString("AutoCad.AttributeValues.F" & iList, iBlock, "")
                 Do Until tmpAttrValue = ""
                     If UCase(tmpAttrValue) = UCase(cBlock.Name) Then
-                        ' BlockNames holds the ini key number as text, not the block name, so keys
-                        ' like "2.Check.1" can be built from it later. Its order follows the
+                        ' BlockKeys holds the ini key number as text, so keys like "2.Check.1" can
+                        ' be built from it later. Its order follows the
                         ' drawing's block table, not the ini numbering.
-                        ReDim Preserve BlockNames(BlockNames.Length)
-                        BlockNames(BlockNames.Length - 1) = iBlock
+                        ReDim Preserve BlockKeys(BlockKeys.Length)
+                        BlockKeys(BlockKeys.Length - 1) = iBlock
                     End If
                     iBlock = iBlock + 1
                     tmpAttrValue = iniFile.GetString("AutoCad.AttributeValues.F" & iList, iBlock, "")
@@ -59,7 +55,7 @@ Partial Public Class FormMain
             Next
             ' When the drawing has no approved block, that counts as one error and is always
             ' reported, even when ShowAll is False.
-            If BlockNames.Length = 0 Then
+            If BlockKeys.Length = 0 Then
                 iLayoutErrors = iLayoutErrors + 1
                 LayoutErrStr = "<tr><td class=""nmiddle""><b>Attributvärden per layout</b></td><td class=""wmiddle""><font color=red><img src=cancel.gif>Hittade ingen godkänd namnruta.</font></td></tr>"
                 'Skriver lista
@@ -68,36 +64,36 @@ Partial Public Class FormMain
             Else
 
                 LayoutErrStr = ""
-                For Each xLayoutError In odaApp.ActiveDocument.Layouts
+                For Each oLayout In odaApp.ActiveDocument.Layouts
                     ' Reset for each layout so that each layout gets its own underlined heading.
                     tmpAttrValueErr = ""
                     'Loopar igenom alla definierade block som kan godkänna layouten.
-                    For iBlock = 0 To BlockNames.Length - 1
+                    For iBlock = 0 To BlockKeys.Length - 1
                         ' This is set once a reference of this approved block is found in the
                         ' layout, and then no further approved blocks are tried. A layout is
-                        ' judged by the first approved block, in BlockNames order, that it
+                        ' judged by the first approved block, in BlockKeys order, that it
                         ' contains. A layout containing none of them gets no message and no error.
-                        UpdateError = False
+                        blockFound = False
                         'Loopar igenom alla block i layouten
-                        For Each tmpObj In xLayoutError.Block
+                        For Each tmpObj In oLayout.Block
                             ' Only entities whose ObjectName is exactly AcDbBlockReference are
                             ' inspected. Every reference of the approved block in the layout is
                             ' checked, and their messages share the first heading.
                             If tmpObj.ObjectName = "AcDbBlockReference" Then
                                 tmpBlockRef = tmpObj
                                 'Om blocknamnen är lika så har vi igenno
-                                If UCase(tmpBlockRef.Name) = UCase(iniFile.GetString("AutoCad.AttributeValues.F" & iList, BlockNames(iBlock), "")) Then
+                                If UCase(tmpBlockRef.Name) = UCase(iniFile.GetString("AutoCad.AttributeValues.F" & iList, BlockKeys(iBlock), "")) Then
 
                                     ' Läser in attributens fält
-                                    UpdateError = True
+                                    blockFound = True
                                     'Gå direkt på innehållet
                                     AttributesCol = tmpBlockRef.GetAttributes
                                     iAttr = 1
                                     ' Check keys are numbered from 1 and read until the first
                                     ' empty one.
-                                    tmpAttrField = iniFile.GetString("AutoCad.AttributeValues.F" & iList, BlockNames(iBlock) & ".Check." & iAttr, "")
+                                    tmpAttrField = iniFile.GetString("AutoCad.AttributeValues.F" & iList, BlockKeys(iBlock) & ".Check." & iAttr, "")
                                     Do Until tmpAttrField = ""
-                                        tmpAttrValue = iniFile.GetString("AutoCad.AttributeValues.F" & iList, BlockNames(iBlock) & ".Value." & iAttr, "")
+                                        tmpAttrValue = iniFile.GetString("AutoCad.AttributeValues.F" & iList, BlockKeys(iBlock) & ".Value." & iAttr, "")
                                         ' A check with an empty Value pattern is skipped and adds
                                         ' no error.
                                         If tmpAttrValue <> "" Then
@@ -115,15 +111,15 @@ Partial Public Class FormMain
                                                     re = New Regex(tmpAttrValue)
                                                     If re.IsMatch(xAtt.TextString) Then
                                                         If ShowAll Then
-                                                            If tmpAttrValueErr = "" Then tmpAttrValueErr = "<u>" & WebUtility.HtmlEncode(xLayoutError.Name) & ", " & WebUtility.HtmlEncode(tmpBlockRef.Name) & ":</u>"
+                                                            If tmpAttrValueErr = "" Then tmpAttrValueErr = "<u>" & WebUtility.HtmlEncode(oLayout.Name) & ", " & WebUtility.HtmlEncode(tmpBlockRef.Name) & ":</u>"
                                                             tmpAttrValueErr = tmpAttrValueErr & "<br>"
                                                             tmpAttrValueErr = tmpAttrValueErr & "<font color=green><img src=ok.gif>" & WebUtility.HtmlEncode(xAtt.TagString) & " är godkänt</font>"
                                                         End If
                                                     Else
-                                                        If tmpAttrValueErr = "" Then tmpAttrValueErr = "<u>" & WebUtility.HtmlEncode(xLayoutError.Name) & ", " & WebUtility.HtmlEncode(tmpBlockRef.Name) & ":</u>"
+                                                        If tmpAttrValueErr = "" Then tmpAttrValueErr = "<u>" & WebUtility.HtmlEncode(oLayout.Name) & ", " & WebUtility.HtmlEncode(tmpBlockRef.Name) & ":</u>"
                                                         tmpAttrValueErr = tmpAttrValueErr & "<br>"
                                                         tmpAttrValueErr = tmpAttrValueErr & "<font color=red><img src=cancel.gif>" & WebUtility.HtmlEncode(xAtt.TagString) & " är felaktigt"
-                                                        ErrDesc = iniFile.GetString("AutoCad.AttributeValues.F" & iList, BlockNames(iBlock) & ".Value." & iAttr & ".Description", "")
+                                                        ErrDesc = iniFile.GetString("AutoCad.AttributeValues.F" & iList, BlockKeys(iBlock) & ".Value." & iAttr & ".Description", "")
                                                         If ErrDesc <> "" Then
                                                             tmpAttrValueErr = tmpAttrValueErr & " (" & ErrDesc & ")"
                                                         End If
@@ -137,14 +133,14 @@ Partial Public Class FormMain
                                                 End If
                                             Next
                                             If Not Exists Then
-                                                If tmpAttrValueErr = "" Then tmpAttrValueErr = "<u>" & WebUtility.HtmlEncode(xLayoutError.Name) & ", " & WebUtility.HtmlEncode(tmpBlockRef.Name) & ":</u>"
+                                                If tmpAttrValueErr = "" Then tmpAttrValueErr = "<u>" & WebUtility.HtmlEncode(oLayout.Name) & ", " & WebUtility.HtmlEncode(tmpBlockRef.Name) & ":</u>"
                                                 tmpAttrValueErr = tmpAttrValueErr & "<br>"
                                                 tmpAttrValueErr = tmpAttrValueErr & "<font color=red><img src=cancel.gif>" & tmpAttrField & " hittades ej.</font>"
                                                 If iLayoutErrors = 0 Then iLayoutErrors = iLayoutErrors + 1
                                             End If
                                         End If
                                         iAttr = iAttr + 1
-                                        tmpAttrField = iniFile.GetString("AutoCad.AttributeValues.F" & iList, BlockNames(iBlock) & ".Check." & iAttr, "")
+                                        tmpAttrField = iniFile.GetString("AutoCad.AttributeValues.F" & iList, BlockKeys(iBlock) & ".Check." & iAttr, "")
                                     Loop
                                 End If
                             End If
@@ -153,9 +149,9 @@ Partial Public Class FormMain
                             If LayoutErrStr <> "" Then LayoutErrStr = LayoutErrStr & "<br>"
                             LayoutErrStr = LayoutErrStr & tmpAttrValueErr
                         End If
-                        If UpdateError Then Exit For
+                        If blockFound Then Exit For
                     Next
-                Next xLayoutError
+                Next oLayout
                 If LayoutErrStr <> "" Then
                     LayoutErrStr = "<tr><td class=""nmiddle""><b>Attributvärden per layout</b><td class=""wmiddle"">" & LayoutErrStr & "</td></tr>"
                     ' A row holding only passing results is written only when ShowAll is True, and
@@ -179,11 +175,11 @@ Partial Public Class FormMain
     ''' against the layout name through MatchAttributeToLayout. It also adds at most one error.
     ''' </summary>
     Private Sub CheckAttributeValueLayout(ByVal ReportList() As String, ByVal FileListErrors() As Integer, ByVal iList As Integer, ByVal iPos As Integer)
-        Dim BlockNames() As String = New String() {}
+        Dim BlockKeys() As String = New String() {}
         Dim tmpAttrValue As String
         Dim iBlock As Integer
         Dim iLayoutErrors As Integer = 0
-        Dim xLayoutError As TeighaX.IAcadLayout
+        Dim oLayout As TeighaX.IAcadLayout
         Dim cBlock As TeighaX.IAcadBlock
         Dim xAtt As TeighaX.IAcadAttributeReference
         Dim AttributesCol As Object
@@ -191,7 +187,7 @@ Partial Public Class FormMain
         Dim LayoutErrStr As String
         Dim tmpAttrLayout As String
         Dim tmpAttrValueErr As String
-        Dim UpdateError As Boolean
+        Dim blockFound As Boolean
         Dim tmpBlockRef As TeighaX.IAcadBlockReference
         Dim tmpObj As Object
 
@@ -204,14 +200,14 @@ Partial Public Class FormMain
                 tmpAttrValue = iniFile.GetString("AutoCad.AttributeValueLayout.F" & iList, iBlock, "")
                 Do Until tmpAttrValue = ""
                     If UCase(tmpAttrValue) = UCase(cBlock.Name) Then
-                        ReDim Preserve BlockNames(BlockNames.Length)
-                        BlockNames(BlockNames.Length - 1) = iBlock
+                        ReDim Preserve BlockKeys(BlockKeys.Length)
+                        BlockKeys(BlockKeys.Length - 1) = iBlock
                     End If
                     iBlock = iBlock + 1
                     tmpAttrValue = iniFile.GetString("AutoCad.AttributeValueLayout.F" & iList, iBlock, "")
                 Loop
             Next
-            If BlockNames.Length = 0 Then
+            If BlockKeys.Length = 0 Then
                 iLayoutErrors = iLayoutErrors + 1
                 LayoutErrStr = "<tr><td class=""nmiddle""><b>Layoutnamn = attributvärde</b></td><td class=""wmiddle""><font color=red><img src=cancel.gif>Hittade ingen namnruta för matchning av attributvärde.</font></td></tr>"
                 'Skriver lista
@@ -221,46 +217,46 @@ Partial Public Class FormMain
 
                 LayoutErrStr = ""
                 tmpAttrValueErr = ""
-                For Each xLayoutError In odaApp.ActiveDocument.Layouts
+                For Each oLayout In odaApp.ActiveDocument.Layouts
                     tmpAttrValueErr = ""
                     'Loopar igenom alla definierade block som kan godkänna layouten.
-                    For iBlock = 0 To BlockNames.Length - 1
-                        UpdateError = False
+                    For iBlock = 0 To BlockKeys.Length - 1
+                        blockFound = False
                         'Loopar igenom alla block i layouten
-                        For Each tmpObj In xLayoutError.Block
+                        For Each tmpObj In oLayout.Block
                             If tmpObj.ObjectName = "AcDbBlockReference" Then
                                 tmpBlockRef = tmpObj
                                 'Om blocknamnen är lika så har vi igenno
-                                If UCase(tmpBlockRef.Name) = UCase(iniFile.GetString("AutoCad.AttributeValueLayout.F" & iList, BlockNames(iBlock), "")) Then
+                                If UCase(tmpBlockRef.Name) = UCase(iniFile.GetString("AutoCad.AttributeValueLayout.F" & iList, BlockKeys(iBlock), "")) Then
 
                                     ' Läser in attributens fält
-                                    UpdateError = True
+                                    blockFound = True
                                     'Gå direkt på innehållet
                                     AttributesCol = tmpBlockRef.GetAttributes
                                     ' An empty or missing Layout key leaves the block unchecked
                                     ' and adds no error.
-                                    tmpAttrLayout = iniFile.GetString("AutoCad.AttributeValueLayout.F" & iList, BlockNames(iBlock) & ".Layout", "")
+                                    tmpAttrLayout = iniFile.GetString("AutoCad.AttributeValueLayout.F" & iList, BlockKeys(iBlock) & ".Layout", "")
                                     If tmpAttrLayout <> "" Then
                                         Exists = False
                                         For Each xAtt In AttributesCol
                                             If UCase(xAtt.TagString) = UCase(tmpAttrLayout) Then
                                                 Exists = True
-                                                If MatchAttributeToLayout(xLayoutError.Name, xAtt.TextString) Then
+                                                If MatchAttributeToLayout(oLayout.Name, xAtt.TextString) Then
                                                     If ShowAll Then
                                                         ' Each result replaces the layout's message instead
                                                         ' of adding to it. When a layout has several
                                                         ' references or matching tags, only the last message
                                                         ' written is reported for it.
-                                                        tmpAttrValueErr = "<font color=green><img src=ok.gif>Layout " & WebUtility.HtmlEncode(xLayoutError.Name) & ", " & WebUtility.HtmlEncode(tmpBlockRef.Name) & ": " & WebUtility.HtmlEncode(xAtt.TagString) & " matchar layoutnamnet.</font>"
+                                                        tmpAttrValueErr = "<font color=green><img src=ok.gif>Layout " & WebUtility.HtmlEncode(oLayout.Name) & ", " & WebUtility.HtmlEncode(tmpBlockRef.Name) & ": " & WebUtility.HtmlEncode(xAtt.TagString) & " matchar layoutnamnet.</font>"
                                                     End If
                                                 Else
-                                                    tmpAttrValueErr = "<font color=red><img src=cancel.gif>Layout " & WebUtility.HtmlEncode(xLayoutError.Name) & ", " & WebUtility.HtmlEncode(tmpBlockRef.Name) & ": " & WebUtility.HtmlEncode(xAtt.TagString) & " matchar inte layoutnamnet.</font>"
+                                                    tmpAttrValueErr = "<font color=red><img src=cancel.gif>Layout " & WebUtility.HtmlEncode(oLayout.Name) & ", " & WebUtility.HtmlEncode(tmpBlockRef.Name) & ": " & WebUtility.HtmlEncode(xAtt.TagString) & " matchar inte layoutnamnet.</font>"
                                                     If iLayoutErrors = 0 Then iLayoutErrors = iLayoutErrors + 1
                                                 End If
                                             End If
                                         Next
                                         If Not Exists Then
-                                            tmpAttrValueErr = "<font color=red><img src=cancel.gif>Layout " & WebUtility.HtmlEncode(xLayoutError.Name) & ", " & WebUtility.HtmlEncode(tmpBlockRef.Name) & ": " & tmpAttrLayout & " hittades ej.</font>"
+                                            tmpAttrValueErr = "<font color=red><img src=cancel.gif>Layout " & WebUtility.HtmlEncode(oLayout.Name) & ", " & WebUtility.HtmlEncode(tmpBlockRef.Name) & ": " & tmpAttrLayout & " hittades ej.</font>"
                                             If iLayoutErrors = 0 Then iLayoutErrors = iLayoutErrors + 1
                                         End If
                                     End If
@@ -271,9 +267,9 @@ Partial Public Class FormMain
                             If LayoutErrStr <> "" Then LayoutErrStr = LayoutErrStr & "<br>"
                             LayoutErrStr = LayoutErrStr & tmpAttrValueErr
                         End If
-                        If UpdateError Then Exit For
+                        If blockFound Then Exit For
                     Next
-                Next xLayoutError
+                Next oLayout
                 If LayoutErrStr <> "" Then
                     LayoutErrStr = "<tr><td class=""nmiddle""><b>Layoutnamn = attributvärde</b><td class=""wmiddle"">" & LayoutErrStr & "</td></tr>"
                     If iLayoutErrors = 0 And Not ShowAll Then
@@ -298,36 +294,36 @@ Partial Public Class FormMain
     ''' "False".
     ''' </summary>
     Private Sub CheckFrame(ByVal ReportList() As String, ByVal FileListErrors() As Integer, ByVal iList As Integer, ByVal iPos As Integer)
-        Dim BlockNames() As String = New String() {}
-        Dim tmpBlock As Boolean
+        Dim BlockKeys() As String = New String() {}
+        Dim frameApplies As Boolean
         Dim iBlock As Integer
         Dim tmpBlockName As String
         Dim iLayoutErrors As Integer = 0
-        Dim xLayoutError As TeighaX.IAcadLayout
-        Dim tmpCBlock As TeighaX.IAcadBlock
-        Dim xRef As TeighaX.IAcadBlockReference
-        Dim tmpFound As Boolean
-        Dim GodkändForModel As String
-        Dim GodkändFörLayout As String
+        Dim oLayout As TeighaX.IAcadLayout
+        Dim cBlock As TeighaX.IAcadBlock
+        Dim blockRef As TeighaX.IAcadBlockReference
+        Dim frameFound As Boolean
+        Dim approvedForModel As String
+        Dim approvedForLayout As String
         Dim tmpLayoutstr As String
 
         'Är dessa tomma så finns inga krav för denna kontroll, därmed kontrolleras inget.
         If iniFile.GetString("AutoCad.Frame", "AutoCad.Frame.F" & iList, "False") = "True" Then
 
             'Lägger in alla godkända ritningsramar i en array
-            For Each tmpCBlock In odaApp.ActiveDocument.Blocks
+            For Each cBlock In odaApp.ActiveDocument.Blocks
                 iBlock = 1
                 tmpBlockName = iniFile.GetString("AutoCad.Frame.F" & iList, iBlock, "")
                 Do Until tmpBlockName = ""
-                    If UCase(tmpBlockName) = UCase(tmpCBlock.Name) Then
-                        ReDim Preserve BlockNames(BlockNames.Length)
-                        BlockNames(BlockNames.Length - 1) = iBlock
+                    If UCase(tmpBlockName) = UCase(cBlock.Name) Then
+                        ReDim Preserve BlockKeys(BlockKeys.Length)
+                        BlockKeys(BlockKeys.Length - 1) = iBlock
                     End If
                     iBlock = iBlock + 1
                     tmpBlockName = iniFile.GetString("AutoCad.Frame.F" & iList, iBlock, "")
                 Loop
             Next
-            If BlockNames.Length = 0 Then
+            If BlockKeys.Length = 0 Then
                 iLayoutErrors = iLayoutErrors + 1
                 'Skriver lista
                 tmpLayoutstr = "<tr><td class=""nmiddle""><b>Ritningsram per layout</b></td><td class=""wmiddle""><font color=red><img src=cancel.gif>Hittade ingen godkänd ritningsram.</font></td></tr>"
@@ -335,30 +331,30 @@ Partial Public Class FormMain
                 FileListErrors(iPos) = FileListErrors(iPos) + iLayoutErrors
             Else
                 tmpLayoutstr = ""
-                For Each xLayoutError In odaApp.ActiveDocument.Layouts
-                    tmpFound = False
-                    tmpBlock = False
-                    For iBlock = 0 To BlockNames.Length - 1
+                For Each oLayout In odaApp.ActiveDocument.Layouts
+                    frameFound = False
+                    frameApplies = False
+                    For iBlock = 0 To BlockKeys.Length - 1
                         ' These keys are read for each layout because the frames that apply differ
                         ' between model space and paper layouts.
-                        GodkändForModel = iniFile.GetString("AutoCad.Frame.F" & iList, BlockNames(iBlock) & ".Model", "False")
-                        GodkändFörLayout = iniFile.GetString("AutoCad.Frame.F" & iList, BlockNames(iBlock) & ".Layout", "False")
+                        approvedForModel = iniFile.GetString("AutoCad.Frame.F" & iList, BlockKeys(iBlock) & ".Model", "False")
+                        approvedForLayout = iniFile.GetString("AutoCad.Frame.F" & iList, BlockKeys(iBlock) & ".Layout", "False")
                         ' Model space is recognised only by its layout name "Model", compared
                         ' case-insensitively.
-                        If (GodkändForModel = "True" And UCase(xLayoutError.Name) = "MODEL") Or _
-                          (GodkändFörLayout = "True" And UCase(xLayoutError.Name) <> "MODEL") Then
+                        If (approvedForModel = "True" And UCase(oLayout.Name) = "MODEL") Or _
+                          (approvedForLayout = "True" And UCase(oLayout.Name) <> "MODEL") Then
                             ' This marks that at least one frame applies to this layout. A layout
                             ' for which no frame is enabled is neither passed nor failed.
-                            tmpBlock = True
-                            For Each tmpobj In xLayoutError.Block
+                            frameApplies = True
+                            For Each tmpobj In oLayout.Block
                                 If tmpobj.ObjectName = "AcDbBlockReference" Then
-                                    xRef = tmpobj
-                                    If UCase(xRef.Name) = UCase(iniFile.GetString("AutoCad.Frame.F" & iList, BlockNames(iBlock), "")) Then
+                                    blockRef = tmpobj
+                                    If UCase(blockRef.Name) = UCase(iniFile.GetString("AutoCad.Frame.F" & iList, BlockKeys(iBlock), "")) Then
                                         If tmpLayoutstr <> "" Then tmpLayoutstr = tmpLayoutstr & "<br>"
                                         If ShowAll Then
-                                            tmpLayoutstr = tmpLayoutstr & "<font color=green><img src=ok.gif>" & WebUtility.HtmlEncode(xLayoutError.Name) & ": " & WebUtility.HtmlEncode(xRef.Name)
+                                            tmpLayoutstr = tmpLayoutstr & "<font color=green><img src=ok.gif>" & WebUtility.HtmlEncode(oLayout.Name) & ": " & WebUtility.HtmlEncode(blockRef.Name)
                                         End If
-                                        tmpFound = True
+                                        frameFound = True
                                         ' The GoTo leaves the entity loop at the first matching
                                         ' frame reference, and the test at End_Check then also
                                         ' leaves the approved-frame loop.
@@ -368,18 +364,18 @@ Partial Public Class FormMain
                             Next tmpobj
                         End If
 End_Check:
-                        If tmpFound Then Exit For
+                        If frameFound Then Exit For
                     Next
                     ' The error is raised only when some frame applied to the layout and none of
                     ' them was found in it.
-                    If tmpBlock AndAlso Not tmpFound Then
+                    If frameApplies AndAlso Not frameFound Then
                         ' This is capped at one error per file for this check, as in the attribute
                         ' checks.
                         If iLayoutErrors = 0 Then iLayoutErrors = iLayoutErrors + 1
                         If tmpLayoutstr <> "" Then tmpLayoutstr = tmpLayoutstr & "<br>"
-                        tmpLayoutstr = tmpLayoutstr & "<font color=red><img src=cancel.gif>" & WebUtility.HtmlEncode(xLayoutError.Name) & ": Layouten saknar godkänd ritningsram.</font>"
+                        tmpLayoutstr = tmpLayoutstr & "<font color=red><img src=cancel.gif>" & WebUtility.HtmlEncode(oLayout.Name) & ": Layouten saknar godkänd ritningsram.</font>"
                     End If
-                Next xLayoutError
+                Next oLayout
                 If tmpLayoutstr <> "" Then
                     tmpLayoutstr = "<tr><td class=""nmiddle""><b>Ritningsram per layout</b><td class=""wmiddle"">" & tmpLayoutstr & "</td></tr>"
                     If iLayoutErrors = 0 And Not ShowAll Then
