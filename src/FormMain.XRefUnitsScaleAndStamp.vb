@@ -4,13 +4,6 @@ Partial Public Class FormMain
     Inherits System.Windows.Forms.Form
 
 
-#Region "Variables"
-
-
-
-#End Region
-
-
 #Region "Check document"
 
 
@@ -56,9 +49,9 @@ Partial Public Class FormMain
                         'Börjar i aktuell katalog
                         If (InStr(oodaBl.Path, "..\") > 0) Then
 
-                            Dim dummy As String = oodaBl.Path
-                            While (InStr(dummy, "..\") > 0)
-                                dummy = dummy.Substring(3)
+                            Dim restPath As String = oodaBl.Path
+                            While (InStr(restPath, "..\") > 0)
+                                restPath = restPath.Substring(3)
                                 ' When the drawing folder has no backslash left, further "..\"
                                 ' steps leave it as it is, so the result stops climbing instead of
                                 ' failing.
@@ -66,33 +59,29 @@ Partial Public Class FormMain
                                     strDocPath = strDocPath.Substring(0, strDocPath.LastIndexOf(System.IO.Path.DirectorySeparatorChar))
                                 End If
                             End While
-                            xrefPath = strDocPath & "\" & dummy
+                            xrefPath = strDocPath & "\" & restPath
                         ElseIf (InStr(oodaBl.Path, ".\") > 0) Then
-                            Dim dummy As String = oodaBl.Path
-                            dummy = dummy.Substring(2)
+                            Dim restPath As String = oodaBl.Path
+                            restPath = restPath.Substring(2)
 
-                            xrefPath = strDocPath & "\" & dummy
+                            xrefPath = strDocPath & "\" & restPath
                         Else
                             xrefPath = oodaBl.Path
                         End If
                         Try
                             ' Dir returns an empty string when nothing matches. An exception from
                             ' a malformed path is caught below and reported as a missing file too.
-                            Dim dummy As String = Dir(xrefPath, FileAttribute.Normal)
-                            If (dummy = "") Then
+                            Dim foundFile As String = Dir(xrefPath, FileAttribute.Normal)
+                            If (foundFile = "") Then
 
                                 If CheckReportCurrentRow = "" Then
                                     CheckReportCurrentRow = "<u>" & oBlHelp.Name & ":</u>"
                                 End If
                                 CheckReportCurrentRow = CheckReportCurrentRow & "<br><font color=red><img src=cancel.gif>" & xrefPath & " existerar ej.</font>"
-                                ' Both branches jump to lblAfter, past the branch that reports a
-                                ' found file. The count for the whole XRef check rises to 1 at
-                                ' most, however many xrefs or rules fail.
-                                If Not nSubErrorsTemp = 0 Then
-                                    GoTo lblAfter
-                                Else
+                                ' The count for the whole XRef check rises to 1 at most, however
+                                ' many xrefs or rules fail.
+                                If nSubErrorsTemp = 0 Then
                                     nSubErrorsTemp = nSubErrorsTemp + 1
-                                    GoTo lblAfter
                                 End If
                             Else
                                 If ShowAll Then
@@ -102,9 +91,6 @@ Partial Public Class FormMain
                                     CheckReportCurrentRow = CheckReportCurrentRow & "<br><font color=green><img src=ok.gif>" & xrefPath & " existerar.</font>"
                                 End If
                             End If
-
-
-lblAfter:
                         Catch ex As Exception
                             If CheckReportCurrentRow = "" Then
                                 CheckReportCurrentRow = "<u>" & oBlHelp.Name & ":</u>"
@@ -166,12 +152,12 @@ lblAfter:
                     tmpstr = iniFile.GetString("AutoCad.XRef.F" & iList, "MaxLevelsBack", "")
                     If Not tmpstr = "" Then
                         MaxLevelsBack = CInt(tmpstr)
-                        Dim dummy As String = oodaBl.Path
+                        Dim restPath As String = oodaBl.Path
                         Dim levels As Integer = 0
                         ' Counts every "..\" in the path, so "..\..\a.dwg" gives 2. An absolute
                         ' path gives 0, which fails any MinLevelsBack above 0.
-                        While (InStr(dummy, "..\") > 0)
-                            dummy = dummy.Substring(3)
+                        While (InStr(restPath, "..\") > 0)
+                            restPath = restPath.Substring(3)
                             levels += 1
                         End While
 
@@ -197,10 +183,10 @@ lblAfter:
                     tmpstr = iniFile.GetString("AutoCad.XRef.F" & iList, "MinLevelsBack", "")
                     If Not tmpstr = "" Then
                         MinLevelsBack = CInt(tmpstr)
-                        Dim dummy As String = oodaBl.Path
+                        Dim restPath As String = oodaBl.Path
                         Dim levels As Integer = 0
-                        While (InStr(dummy, "..\") > 0)
-                            dummy = dummy.Substring(3)
+                        While (InStr(restPath, "..\") > 0)
+                            restPath = restPath.Substring(3)
                             levels += 1
                         End While
 
@@ -302,7 +288,7 @@ lblAfter:
             ' With ShowAll off, only failures write rows, so a non-empty report here means at
             ' least one failure.
             If CheckReport <> "" Then
-                CheckReport = "<tr><td class=" & Chr(34) & "nmiddle" & Chr(34) & ">" & "<b>XRef</b>" & "</td><td class=" & Chr(34) & "wmiddle" & Chr(34) & ">" & CheckReport & "</td></tr>"
+                CheckReport = "<tr><td class=""nmiddle""><b>XRef</b></td><td class=""wmiddle"">" & CheckReport & "</td></tr>"
                 If nSubErrorsTemp <> 0 Or ShowAll = True Then
                     ReportList(iPos) = ReportList(iPos) + CheckReport
                 End If
@@ -330,18 +316,15 @@ lblAfter:
         ' an integer code with the configured number, and the optional Description only changes
         ' the failure text.
         Dim nSubErrorsTemp As Integer = 0
-        Dim isOK As Boolean = False
 
         Dim CheckReport As String = ""
         If iniFile.GetString("AutoCad.Units", "AutoCad.Units.F" & iList, "False") = "True" Then
-            CheckReport = "<tr><td class=" & Chr(34) & "nmiddle" & Chr(34) & ">" & "<b>Enhet (units)</b>" & "</td>"
+            CheckReport = "<tr><td class=""nmiddle""><b>Enhet (units)</b></td>"
             Try
                 Dim DrwUnits As Object
                 Dim tmpstr As String
                 Dim Description As String
                 DrwUnits = odaApp.ActiveDocument.GetVariable("INSUNITS")
-
-                isOK = False
 
                 tmpstr = iniFile.GetString("AutoCad.Units.F" & iList, "Insunits", "")
 
@@ -349,17 +332,17 @@ lblAfter:
                     If CInt(tmpstr) <> CInt(DrwUnits) Then
                         Description = iniFile.GetString("AutoCad.Units.F" & iList, "Description", "")
                         If Not Description = "" Then
-                            CheckReport = CheckReport & "<td class=" & Chr(34) & "wmiddle" & Chr(34) & "><font color=red><img src=cancel.gif>Felaktig enhet (" & Description & ").</font></td></tr>"
+                            CheckReport = CheckReport & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Felaktig enhet (" & Description & ").</font></td></tr>"
                         Else
-                            CheckReport = CheckReport & "<td class=" & Chr(34) & "wmiddle" & Chr(34) & "><font color=red><img src=cancel.gif>Felaktig enhet.</font></td></tr>"
+                            CheckReport = CheckReport & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Felaktig enhet.</font></td></tr>"
                         End If
                         nSubErrorsTemp = nSubErrorsTemp + 1
                     Else
-                        CheckReport = CheckReport & "<td class=" & Chr(34) & "wmiddle" & Chr(34) & "><font color=green><img src=ok.gif>Godkänd enhet.</font></td></tr>"
+                        CheckReport = CheckReport & "<td class=""wmiddle""><font color=green><img src=ok.gif>Godkänd enhet.</font></td></tr>"
                     End If
                 End If
             Catch ex As Exception
-                CheckReport = CheckReport & "<td class=" & Chr(34) & "wmiddle" & Chr(34) & "><font color=red><img src=cancel.gif>Kontrollen kunde inte genomföras.</font></td></tr>"
+                CheckReport = CheckReport & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Kontrollen kunde inte genomföras.</font></td></tr>"
                 nSubErrorsTemp = nSubErrorsTemp + 1
             End Try
 
@@ -376,7 +359,7 @@ lblAfter:
 #End Region
 
 
-#Region "Scalfaktor (linjetyp)"
+#Region "Skalfaktor (linjetyp)"
     ''' <summary>
     ''' Kontrollerar om den linjeskala som är vald i ritningen matchar mot kravet enligt inställningsfilen.
     ''' </summary>
@@ -391,7 +374,7 @@ lblAfter:
 
         Dim CheckReport As String = ""
         If iniFile.GetString("AutoCad.Scale", "AutoCad.Scale.F" & iList, "False") = "True" Then
-            CheckReport = "<tr><td class=" & Chr(34) & "nmiddle" & Chr(34) & ">" & "<b>Linjeskala</b>" & "</td>"
+            CheckReport = "<tr><td class=""nmiddle""><b>Linjeskala</b></td>"
             Try
                 Dim dwgScale As Object
                 dwgScale = odaApp.ActiveDocument.GetVariable("LTSCALE")
@@ -423,13 +406,13 @@ lblAfter:
                 Loop
 
                 If isOK = False Then
-                    CheckReport = CheckReport & "<td class=" & Chr(34) & "wmiddle" & Chr(34) & "><font color=red><img src=cancel.gif>Felaktig linjeskala (" & CStr(dwgScale) & ").</font></td></tr>"
+                    CheckReport = CheckReport & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Felaktig linjeskala (" & CStr(dwgScale) & ").</font></td></tr>"
                     nSubErrorsTemp = nSubErrorsTemp + 1
                 Else
-                    CheckReport = CheckReport & "<td class=" & Chr(34) & "wmiddle" & Chr(34) & "><font color=green><img src=ok.gif>Godkänd linjeskala.</font></td></tr>"
+                    CheckReport = CheckReport & "<td class=""wmiddle""><font color=green><img src=ok.gif>Godkänd linjeskala.</font></td></tr>"
                 End If
             Catch ex As Exception
-                CheckReport = CheckReport & "<td class=" & Chr(34) & "wmiddle" & Chr(34) & "><font color=red><img src=cancel.gif>Kontrollen kunde inte genomföras.</font></td></tr>"
+                CheckReport = CheckReport & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Kontrollen kunde inte genomföras.</font></td></tr>"
                 nSubErrorsTemp = nSubErrorsTemp + 1
             End Try
 
@@ -456,7 +439,7 @@ lblAfter:
     ''' </summary>
     ''' <param name="ReportList">Array with all File Reports</param>
     ''' <param name="FileListErrors">Array with no.of errors in all files</param>
-    ''' <param name="iList">Whitch Namstamp to use</param>
+    ''' <param name="iList">Which name stamp to use</param>
     ''' <param name="iPos">Current pos in File-list</param>
     ''' <remarks></remarks>
     Private Sub CheckStamp(ByVal ReportList As String(), ByVal FileListErrors As Integer(), ByVal iList As Integer, ByVal iPos As Integer)
@@ -465,13 +448,13 @@ lblAfter:
         ' error at most is counted for the file.
         Dim nSubErrorsTemp As Integer = 0
 
-        Dim tmpBlockArray() As String
+        Dim StampKeys() As String
         ' A bound of -1 gives an empty array, so Length is 0 until a match is added.
-        ReDim tmpBlockArray(-1)
+        ReDim StampKeys(-1)
         Dim index As Integer
         Dim tmpstr As String
-        Dim layoutX As Integer
-        Dim named As String
+        Dim iKey As Integer
+        Dim forModel As String
 
 
         Dim Blockreference As IAcadBlockReference
@@ -493,8 +476,8 @@ lblAfter:
                         ' The new upper bound equals the old length, so the array grows by one and
                         ' the new slot is the last one. It stores the entry number as text so that
                         ' the ".Model" and ".Layout" keys can be built from it.
-                        ReDim Preserve tmpBlockArray(tmpBlockArray.Length)
-                        tmpBlockArray(tmpBlockArray.Length - 1) = index
+                        ReDim Preserve StampKeys(StampKeys.Length)
+                        StampKeys(StampKeys.Length - 1) = index
                     End If
                     index = index + 1
                     tmpstr = iniFile.GetString("AutoCad.Stamp.F" & iList, index, "")
@@ -502,13 +485,13 @@ lblAfter:
             Next
 
             'Resultat
-            If tmpBlockArray.Length = 0 Then
+            If StampKeys.Length = 0 Then
                 'Filen innehåller inget godkänt namn
                 nSubErrorsTemp = nSubErrorsTemp + 1
                 ' With no approved block defined in the drawing, this row is written even when
                 ' ShowAll is off.
-                CheckReportCurrentRow = "<tr><td class=" & Chr(34) & "nmiddle" & Chr(34) & ">" & "<b>Namnruta per layout</b>" & "</td>"
-                CheckReportCurrentRow = CheckReportCurrentRow & "<td class=" & Chr(34) & "wmiddle" & Chr(34) & "><font color=red><img src=cancel.gif>" & "Hittade ingen godkänd namnruta." & "</font></td></tr>"
+                CheckReportCurrentRow = "<tr><td class=""nmiddle""><b>Namnruta per layout</b></td>"
+                CheckReportCurrentRow = CheckReportCurrentRow & "<td class=""wmiddle""><font color=red><img src=cancel.gif>Hittade ingen godkänd namnruta.</font></td></tr>"
 
                 ReportList(iPos) = ReportList(iPos) + CheckReportCurrentRow
                 FileListErrors(iPos) = FileListErrors(iPos) + nSubErrorsTemp
@@ -519,16 +502,16 @@ lblAfter:
                     Dim foundGoodStamp As Boolean = False
                     ' A layout that no entry applies to is never checked and cannot fail.
                     Dim doCheck As Boolean = False
-                    For layoutX = 0 To tmpBlockArray.Length - 1
+                    For iKey = 0 To StampKeys.Length - 1
                         ' "<n>.Model" makes entry n apply to the model layout, and "<n>.Layout"
                         ' makes it apply to every other layout. Both default to "False", so an
                         ' entry with neither applies nowhere.
-                        named = iniFile.GetString("AutoCad.Stamp.F" & iList, tmpBlockArray(layoutX) & ".Model", "False") ' this is the definition in template-file
-                        tmpstr = iniFile.GetString("AutoCad.Stamp.F" & iList, tmpBlockArray(layoutX) & ".Layout", "False") ' this is the definition in template-file
+                        forModel = iniFile.GetString("AutoCad.Stamp.F" & iList, StampKeys(iKey) & ".Model", "False") ' this is the definition in template-file
+                        tmpstr = iniFile.GetString("AutoCad.Stamp.F" & iList, StampKeys(iKey) & ".Layout", "False") ' this is the definition in template-file
                         ' And binds tighter than Or in Visual Basic, so this reads as (Model entry
                         ' and model layout) or (Layout entry and paper layout). Adding parentheses
                         ' around the Or would change which entries apply to which layout.
-                        If named = "True" And UCase(layout.Name) = "MODEL" Or tmpstr = "True" And UCase(layout.Name) <> "MODEL" Then
+                        If forModel = "True" And UCase(layout.Name) = "MODEL" Or tmpstr = "True" And UCase(layout.Name) <> "MODEL" Then
                             ' do check according to tmpstr
                             doCheck = True
                             ' Only references placed directly in the layout's block are examined.
@@ -538,7 +521,7 @@ lblAfter:
                                 If element.ObjectName = "AcDbBlockReference" Then
                                     Blockreference = element
                                     ' then check block name
-                                    If UCase(Blockreference.Name) = UCase(iniFile.GetString("AutoCad.Stamp.F" & iList, tmpBlockArray(layoutX), "")) Then
+                                    If UCase(Blockreference.Name) = UCase(iniFile.GetString("AutoCad.Stamp.F" & iList, StampKeys(iKey), "")) Then
                                         ' The blockname from the settings file exists in the layout
                                         If CheckReportCurrentRow <> "" Then
                                             CheckReportCurrentRow = CheckReportCurrentRow & "<br>"
@@ -568,9 +551,8 @@ lblAfter:
                     End If
                 Next
                 If CheckReportCurrentRow <> "" Then
-                    CheckReportCurrentRow = "<tr><td class=" & Chr(34) & "nmiddle" & Chr(34) & ">" & "<b>Namnruta per layout</b>" & "<td class=" & Chr(34) & "wmiddle" & Chr(34) & ">" & CheckReportCurrentRow & "</td></tr>"
-                    ' Equivalent to: errors were found or ShowAll is on.
-                    If Not (nSubErrorsTemp = 0 And Not ShowAll) Then
+                    CheckReportCurrentRow = "<tr><td class=""nmiddle""><b>Namnruta per layout</b><td class=""wmiddle"">" & CheckReportCurrentRow & "</td></tr>"
+                    If nSubErrorsTemp <> 0 Or ShowAll Then
                         ReportList(iPos) = ReportList(iPos) + CheckReportCurrentRow
                     End If
                     FileListErrors(iPos) = FileListErrors(iPos) + nSubErrorsTemp
@@ -583,7 +565,7 @@ lblAfter:
 #End Region
 
 
-#Region "Föramnade ordentligt"
+#Region "Textstil"
     ''' <summary>
     ''' Looks only at model space and only at single-line text and MText. Styles used by dimensions,
     ''' attributes or paper-space text are not seen. The style names are compared without regard to
