@@ -430,8 +430,7 @@ Partial Public Class FormMain
         Next
 
         If ErrCount = 0 Then
-            ' Inside this branch the test reduces to ShowAll.
-            If Not (ErrCount = 0 And Not ShowAll) Then
+            If ShowAll Then
                 htmlString &= "<b>Dublettkontroll av filer genomförd.</b><br>"
                 htmlString = htmlString & "<font color=green><img src=ok.gif>Inga dubletter hittades.</font>"
                 htmlString &= "<br><br>"

@@ -210,10 +210,9 @@ Partial Public Class FormMain
 
         LoadFoldersAndFiles(TextBoxFolder.Text, RadioButtonFolder.Checked, selectedcheck)
 
-        Dim maxFilesWarningstring As String = settingsfile.GetString("Settings", "MaxFilesWarning", "100")
         ' CInt throws if the MaxFilesWarning setting is not numeric. The default is 100 files
         ' across all three lists.
-        Dim maxFilesWarning As Integer = CInt(maxFilesWarningstring)
+        Dim maxFilesWarning As Integer = CInt(settingsfile.GetString("Settings", "MaxFilesWarning", "100"))
 
         If FileListAll1.Length + FileListAll2.Length + FileListAll3.Length > maxFilesWarning Then
             If MsgBox("Antal filer som kommer att kontrolleras är " & (FileListAll1.Length + FileListAll2.Length + FileListAll3.Length) & ". Det ta kan ta lång tid och belasta datorn. Vill du fortsätta?", MsgBoxStyle.OkCancel) <> MsgBoxResult.Ok Then
@@ -391,7 +390,6 @@ Partial Public Class FormMain
         If FormReport.DialogResult = DialogResult.Cancel Then Exit Sub
 
         Dim report As String
-        Dim rep As String
         Dim folder As String
         Dim fileNow As Date = Now
         If FormReport.DialogResult = DialogResult.OK Then
@@ -426,7 +424,6 @@ Partial Public Class FormMain
             FileCopy(GetDirFromPath(Application.ExecutablePath) & "upArrow.gif", folder & "upArrow.gif")
         End If
 
-        rep = report
         Dim fs As New System.IO.FileStream(report, System.IO.FileMode.Create, System.IO.FileAccess.Write)
         ' Encoding.Default is the system ANSI code page. The page declares no charset, so Swedish
         ' letters display correctly only if the browser assumes the same code page.
@@ -438,9 +435,9 @@ Partial Public Class FormMain
         ' Opens the report with whatever program the desktop associates with .html: on Unix through
         ' xdg-open (Mono's shell execute cannot open a document), elsewhere through Windows.
         If Environment.OSVersion.Platform = PlatformID.Unix Then
-            Process.Start("xdg-open", """" & rep & """")
+            Process.Start("xdg-open", """" & report & """")
         Else
-            Process.Start(rep)
+            Process.Start(report)
         End If
 
     End Sub
